@@ -614,7 +614,7 @@ Partial Public Class MainWindow
                     ' gc, and new IDs count up from it. For example, a last tariff of 1100042 and
                     ' two new names give 1100043 and 1100044. This relies on gc listing the range
                     ' in ascending order.
-                    For Each tarief In CurrentTarieven.gc
+                    For Each tarief In CurrentTarieven.Tarief
                         If tarief.TariffPrivate_ID > 1100000 And tarief.TariffPrivate_ID < 1199999 Then
                             lTariefValue = tarief.TariffPrivate_ID
                             sDescription = Strings.Replace(oMed.Name.ToLower.Trim, "**", "'", 1, -1, CompareMethod.Binary)
@@ -807,7 +807,7 @@ Partial Public Class MainWindow
                     Dim lTariefValue As Integer = 1000000
                     Dim oTariefMedication As New Request.Tarief
                     Dim sDescription As String = String.Empty
-                    For Each tarief In CurrentTarieven.gc
+                    For Each tarief In CurrentTarieven.Tarief
                         If tarief.TariffPrivate_ID > 1000000 And tarief.TariffPrivate_ID < 1099999 Then
                             lTariefValue = tarief.TariffPrivate_ID
                             sDescription = Strings.Replace(oMed.Name.ToLower.Trim, "**", "'", 1, -1, CompareMethod.Binary)
@@ -886,7 +886,7 @@ Partial Public Class MainWindow
                                         lTariefValue = 1200199
                                     End If
                                 End If
-                                For Each tarief In CurrentTarieven.gc
+                                For Each tarief In CurrentTarieven.Tarief
                                     If tarief.TariffPrivate_ID > 1200000 And tarief.TariffPrivate_ID < 1201999 Then
                                         If lTariefValue = tarief.TariffPrivate_ID Then
                                             bIsFound = True

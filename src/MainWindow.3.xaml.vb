@@ -20,28 +20,6 @@ Partial Public Class MainWindow
 
 #Region "Controls"
 
-    Friend WithEvents LayoutRoot As Grid
-    Friend WithEvents Ribbon As System.Windows.Controls.Ribbon.Ribbon
-    Friend WithEvents RibbonQuickAccessToolBar As System.Windows.Controls.Ribbon.RibbonQuickAccessToolBar
-    Friend WithEvents RibbonTab_Start As System.Windows.Controls.Ribbon.RibbonTab
-    Friend WithEvents RibbonTab_Tab_Clipboard_Group_Clipboard_RibbonButton_Clipboard As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents cmdExpand As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents cmdHelp As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents lblStartUP As Label
-    Friend WithEvents datagridPatienten As DataGrid
-    Friend WithEvents lbl_StatusPatient_Exists As Label
-    Friend WithEvents lbl_InformatieDatum_Exists As Label
-    Friend WithEvents lbl_URL_Exists As Label
-    Friend WithEvents lblSendMail_Exists As Label
-    Friend WithEvents btnSendMail_Serial As Button
-    Friend WithEvents tabControlRalveVio As TabControl
-    Friend WithEvents Tab_ShowPatient_Single As TabItem
-    Friend WithEvents Grid_ShowPatient_Single As Grid
-    Friend WithEvents btnSendMail As Button
-    Friend WithEvents Tab_Website_Patient As TabItem
-    Friend WithEvents GridWebsite_Patient As Grid
-    Friend WithEvents lblStatusBarAccesstext As Label
-    Friend WithEvents ProgressBar As System.Windows.Controls.ProgressBar
 
 #End Region
 

@@ -401,5 +401,12 @@ Partial Public Class MainWindow
 
     End Sub
 
+    ''' <summary>
+    ''' The page has been clicked, so the hint to click it first before printing has done its work.
+    ''' </summary>
+    Private Sub WebBrowserRalveVio_MouseDown(sender As Object, e As MouseButtonEventArgs)
+        lblClickFirst.Visibility = Windows.Visibility.Hidden
+    End Sub
+
 #End Region
 End Class

@@ -13,6 +13,7 @@ Imports Newtonsoft.Json.Linq
 ''' </summary>
 Module RalveVioModule
     Public Const URL_RalveVio_WebSite As String = "http://www.ralvevio.example"
+    Public Const vbDblQuote As String = """"
 
     Private Const URL_RalveVio_Api_Test As String = "https://api.drasatra.example/"
     Private Const URL_RalveVio_Api_Productie As String = "https://api.drasatra.example/"
@@ -199,7 +200,7 @@ Module RalveVioModule
             If (con.State And ConnectionState.Open) = 0 Then
                 con.Open()
             End If
-        Catch e As Data.OleDb.OleDbException
+        Catch e As OleDbException
             MsgBox("De verbinding met de MeldaVik database is niet gelukt bij het opstarten:" & Environment.NewLine & Environment.NewLine & e.Message, vbCritical + vbQuestion + vbMsgBoxSetForeground, "MeldaVik")
         Catch ex As Exception
             MsgBox("InitilizeAll Fout:" & Environment.NewLine & Environment.NewLine & ex.Message, vbInformation + vbMsgBoxSetForeground, "MeldaVik")

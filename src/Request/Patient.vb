@@ -85,7 +85,7 @@ Namespace Request
                     Else
                         EMail2Send = True
                     End If
-                    If EMailToSent Then Return EMailToSent
+                    If EMail2Send Then Return EMail2Send
                 End If
 
                 ' A parseable send date means send again only once it is older than
@@ -112,7 +112,7 @@ Namespace Request
                     Else
                         EMailRecieved = False
                     End If
-                    If EMailRecieved Then Return EMailToRecieved
+                    If EMailRecieved Then Return EMailRecieved
                 End If
 
                 ' A received date within the last DelayTimeInMonths_EMail weeks counts as

@@ -1082,7 +1082,7 @@ Partial Public Class MainWindow
                 If colBehandeling.Count > 0 Then
                     If colBehandeling.First.Item_TariffPrivate_ID = 5870 Then
                         If lMTIDrasatra <> 0 Then
-                            lMTIMeldaVik = 5870
+                            lMTIMeldaVik = 5871
                             lMTIDrasatra = 1
                             bIsItems(4) = True
                         End If
@@ -1363,7 +1363,6 @@ Partial Public Class MainWindow
                         sSQL = sSQL & "," & 0
                         sSQL = sSQL & "," & 0
                         sSQL = sSQL & "," & 0
-                        sSQL = sSQL & "," & 0
                         sSQL = sSQL & ",?" '32 lengte van het veld
                         sSQL = sSQL & "," & "''"
                         sSQL = sSQL & ",?" '60 lengte van het veld
@@ -1406,7 +1405,6 @@ Partial Public Class MainWindow
                         sSQL = "INSERT INTO TariffPrivate(TariffPrivate_ID, FO1, FO2, FN1, FN2, FS, IT, IO, Invoice, Points, Element, Surfaces, LabCosts, Authorization_Obliged, Abbreviation_English, Tariffcode_English, Description_English, Abbreviation_Dutch, Tariffcode_Dutch, Description_Dutch, Hygienist_Permitted, Dental_Location, OverruleHourTariff, LabCostsDefault, DefaultTime, UPT, NZa2012, UPT2013and2014)"
                         sSQL = sSQL & "VALUES ("
                         sSQL = sSQL & Medicijn.TariffPrivate_ID
-                        sSQL = sSQL & "," & 0
                         sSQL = sSQL & "," & 0
                         sSQL = sSQL & "," & 0
                         sSQL = sSQL & "," & 0
@@ -1487,7 +1485,6 @@ Partial Public Class MainWindow
                         sSQL = "INSERT INTO TariffPrivate(TariffPrivate_ID, FO1, FO2, FN1, FN2, FS, IT, IO, Invoice, Points, Element, Surfaces, LabCosts, Authorization_Obliged, Abbreviation_English, Tariffcode_English, Description_English, Abbreviation_Dutch, Tariffcode_Dutch, Description_Dutch, Hygienist_Permitted, Dental_Location, OverruleHourTariff, LabCostsDefault, DefaultTime, UPT, NZa2012, UPT2013and2014)"
                         sSQL = sSQL & "VALUES ("
                         sSQL = sSQL & Medicijn.TariffPrivate_ID
-                        sSQL = sSQL & "," & 0
                         sSQL = sSQL & "," & 0
                         sSQL = sSQL & "," & 0
                         sSQL = sSQL & "," & 0

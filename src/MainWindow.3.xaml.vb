@@ -53,25 +53,25 @@ Partial Public Class MainWindow
                     Dim result As MsgBoxResult = SendMail(oPatient)
 
                     If result = MsgBoxResult.Ok Then
-                        If InStr(CurrentPatient.EMail_Verzonden, "Nee") Then
-                            CurrentPatient.EMail_Verzonden = "Ja"
+                        If InStr(oPatient.EMail_Verzonden, "Nee") Then
+                            oPatient.EMail_Verzonden = "Ja"
                             btnSendMail.IsEnabled = False
                         End If
                         lMailNU += 1
                     ElseIf result = MsgBoxResult.Cancel Or result = MsgBoxResult.Abort Then
                         lblStatusBarAccesstext.Content = "Verzenden afgebroken"
-                        CurrentPatient.EMail_Verzonden = "Nee"
+                        oPatient.EMail_Verzonden = "Nee"
                         Exit For
                     ElseIf result = MsgBoxResult.Ignore Then
                         bZorgMailGekozen = True
-                        CurrentPatient.EMail_Verzonden = "Nee"
+                        oPatient.EMail_Verzonden = "Nee"
                         lblStatusBarAccesstext.Content = "E-mail is NIET verstuurd, ZorgMail niet beschikbaar"
                         lZorgMailNU += 1
                     Else
-                        CurrentPatient.EMail_Verzonden = "Nee"
+                        oPatient.EMail_Verzonden = "Nee"
                     End If
                 Else
-                    CurrentPatient.EMail_Verzonden = "Nee"
+                    oPatient.EMail_Verzonden = "Nee"
                     lblStatusBarAccesstext.Content = "E-mail is NIET verstuurd, ZorgMail niet beschikbaar"
                     lZorgMailNU += 1
                 End If

@@ -249,7 +249,6 @@ Partial Public Class MainWindow
                 strDefaultBrowser = regKey.GetValue(Nothing).ToString.ToLower.Replace(strIdentifier, "")
                 If Not strDefaultBrowser.EndsWith("exe") Then strDefaultBrowser = strDefaultBrowser.Substring(0, strDefaultBrowser.LastIndexOf(".exe") + 4)
             Catch
-            Finally
                 strDefaultBrowser = strError
             End Try
         Finally

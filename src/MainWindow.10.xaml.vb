@@ -611,8 +611,8 @@ Partial Public Class MainWindow
                     Dim oTariefMedication As New Request.Tarief
                     Dim sDescription As String = String.Empty
                     ' When no name matches, lTariefValue ends on the last in-range tariff met in
-                    ' gc, and new IDs count up from it. For example, a last tariff of 1100042 and
-                    ' two new names give 1100043 and 1100044. This relies on gc listing the range
+                    ' Tarief, and new IDs count up from it. For example, a last tariff of 1100042 and
+                    ' two new names give 1100043 and 1100044. This relies on Tarief listing the range
                     ' in ascending order.
                     For Each tarief In CurrentTarieven.Tarief
                         If tarief.TariffPrivate_ID > 1100000 And tarief.TariffPrivate_ID < 1199999 Then

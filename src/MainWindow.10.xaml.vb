@@ -1083,7 +1083,6 @@ Partial Public Class MainWindow
                     If colBehandeling.First.Item_TariffPrivate_ID = 5870 Then
                         If lMTIDrasatra <> 0 Then
                             lMTIMeldaVik = 5871
-                            lMTIDrasatra = 1
                             bIsItems(4) = True
                         End If
                     Else
@@ -1822,6 +1821,7 @@ Partial Public Class MainWindow
                                    , con)
                     cmd.Parameters.AddWithValue("?", ActivePatient.Patient_ID)
                     cmd.ExecuteNonQuery()
+                    lblAsaCurrent_Value.Content = CInt(lblAnamnese_Value.Content).ToString
                 End If
                 ' The value is stored as dateAnamnese plus the current time of day.
                 ' m_dateLastSaved is rebuilt the same way for the next save's check against
@@ -1840,7 +1840,6 @@ Partial Public Class MainWindow
                 cmd.ExecuteNonQuery()
 
                 ' Efficiënter om de volgende coding bij de aanvang van het Patient Anamnese in te voegen
-                lblAsaCurrent_Value.Content = CInt(lblAnamnese_Value.Content).ToString
                 lblAsaCurrent_Date.Content = "op " & dateAnamnese.ToShortDateString
             Else
                 ' Without an ASA label, the date read from LastModified_AnamnesisMedical is kept,

@@ -117,6 +117,7 @@ Partial Public Class MainWindow
             ' Reset to 0 before the scan. It only becomes 1, 2 or 3 when a 5862, 5863 or 5864
             ' row is newer than m_dateCovid_Last.
             m_lCovid_Current = 0
+            m_dateCovid_Last = "1/1/1900"
 
             Dim l_Behandeling_List As List(Of Request.Behandeling) = New List(Of Request.Behandeling)()
             'Read the data from the query
@@ -158,7 +159,7 @@ Partial Public Class MainWindow
 
                         Case 5862
 
-                            ' m_dateCovid_Last is a field that is not reset in this method.
+                            ' m_dateCovid_Last is reset to 1/1/1900 before the scan.
                             ' Only a row strictly newer than its current value sets it and
                             ' m_lCovid_Current. Of two triage rows on the same day, the one
                             ' read first (the higher Treatment_ID) wins.

@@ -557,7 +557,7 @@ retry:
                         If strPatientADDR_VNummer = "999999999" Then
                             blnPatient_HasBSN = False
                         ElseIf strPatientADDR_VNummer.Length = 8 Then
-                            strPatientADDR_VNummer = strPatientADDR_VNummer & "0" & strPatientADDR_VNummer
+                            strPatientADDR_VNummer = "0" & strPatientADDR_VNummer
                             blnPatient_HasBSN = True
                         ElseIf strPatientADDR_VNummer.Trim = "" Then
                             blnPatient_HasBSN = False

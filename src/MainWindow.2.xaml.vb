@@ -360,10 +360,10 @@ Partial Public Class MainWindow
                         ' DelayTimeInMonths months.
                         If dLastSend > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now) Then
                             strSendMsg = String.Format("De huidige instelling voor NIET opnieuw verzenden is {0} {1}.", DelayTimeInMonths.ToString(), IIf(DelayTimeInMonths <> 1, "maanden", "maand")) & Environment.NewLine & Environment.NewLine
-                            If (DelayTimeInMonths - DateDiff(DateInterval.Month, Now, dLastSend)) = 1 Then
-                                strSendMsg += "De anamnese is nog " & CStr(DelayTimeInMonths - DateDiff(DateInterval.Month, Now, dLastSend)) & " maand geldig tot "
+                            If (DelayTimeInMonths - DateDiff(DateInterval.Month, dLastSend, Now)) = 1 Then
+                                strSendMsg += "De anamnese is nog " & CStr(DelayTimeInMonths - DateDiff(DateInterval.Month, dLastSend, Now)) & " maand geldig tot "
                             Else
-                                strSendMsg += "De anamnese is nog " & CStr(DelayTimeInMonths - DateDiff(DateInterval.Month, Now, dLastSend)) & " maanden geldig tot "
+                                strSendMsg += "De anamnese is nog " & CStr(DelayTimeInMonths - DateDiff(DateInterval.Month, dLastSend, Now)) & " maanden geldig tot "
                             End If
                             ' The valid-until date is the anamnesis date plus DelayTimeInMonths
                             ' months. For example, with 6 months, a questionnaire from the 10th of
@@ -382,10 +382,10 @@ Partial Public Class MainWindow
                         ' e-mail with a parseable date.
                         If CurrentPatient.EMailToRecieved() AndAlso Date.TryParse(CurrentPatient.EMail_HasBeenRecieved, dLastSend) AndAlso dLastSend > DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now) Then
                             strSendMsg = String.Format("De huidige instelling voor NIET opnieuw verzenden is {0} {1}.", DelayTimeInMonths_EMail.ToString(), IIf(DelayTimeInMonths_EMail <> 1, "weken", "week")) & Environment.NewLine & Environment.NewLine
-                            If (DelayTimeInMonths_EMail - DateDiff(DateInterval.WeekOfYear, Now, dLastSend)) = 1 Then
-                                strSendMsg += "De e-mail is nog " & CStr(DelayTimeInMonths_EMail - DateDiff(DateInterval.WeekOfYear, Now, dLastSend)) & " week geldig tot "
+                            If (DelayTimeInMonths_EMail - DateDiff(DateInterval.WeekOfYear, dLastSend, Now)) = 1 Then
+                                strSendMsg += "De e-mail is nog " & CStr(DelayTimeInMonths_EMail - DateDiff(DateInterval.WeekOfYear, dLastSend, Now)) & " week geldig tot "
                             Else
-                                strSendMsg += "De e-mail is nog " & CStr(DelayTimeInMonths_EMail - DateDiff(DateInterval.WeekOfYear, Now, dLastSend)) & " weken geldig tot "
+                                strSendMsg += "De e-mail is nog " & CStr(DelayTimeInMonths_EMail - DateDiff(DateInterval.WeekOfYear, dLastSend, Now)) & " weken geldig tot "
                             End If
                             strSendMsg += DateAdd(DateInterval.WeekOfYear, DelayTimeInMonths_EMail, dLastSend) & "." & Environment.NewLine & Environment.NewLine
                             strSendMsg += "De e-mail toch verzenden?"

@@ -85,7 +85,7 @@ Namespace Request
                     Else
                         EMail2Send = True
                     End If
-                    If EMail2Send Then Return EMail2Send
+                    If EMailToSent Then Return EMailToSent
                 End If
 
                 ' A parseable send date means send again only once it is older than

@@ -1,9 +1,9 @@
 ' Stands in for the Windows COM library CDO (Collaboration Data Objects), which this machine does
-' not have: only the members that QuareTix calls. Send delivers over SMTP with System.Net.Mail.
+' not have: only the members that QuareTix calls. Send hands the message on to MailKit.
 Imports System.IO
-Imports System.Net
-Imports System.Net.Mail
-Imports System.Text
+Imports MailKit.Net.Smtp
+Imports MailKit.Security
+Imports MimeKit
 
 Namespace CDO
 
@@ -64,39 +64,46 @@ Namespace CDO
         End Sub
 
         ''' <summary>
-        ''' Sends the message to the SMTP server that the configuration names.
+        ''' Sends the message through MailKit to the SMTP server that the configuration names,
+        ''' encrypted from the first byte when smtpusessl is True, as CDO does.
         ''' </summary>
         Public Sub Send()
-            Using oMail As New MailMessage
-                oMail.From = New MailAddress(From)
-                oMail.To.Add([To])
-                If Not String.IsNullOrEmpty(Sender) Then oMail.Sender = New MailAddress(Sender)
-                oMail.Subject = Subject
-                Dim strCharset As String
-                If Not String.IsNullOrEmpty(HTMLBody) Then
-                    oMail.Body = HTMLBody
-                    oMail.IsBodyHtml = True
-                    strCharset = HTMLBodyPart.Charset
-                Else
-                    oMail.Body = TextBody
-                    strCharset = TextBodyPart.Charset
-                End If
-                If String.IsNullOrEmpty(strCharset) Then strCharset = BodyPart.Charset
-                If Not String.IsNullOrEmpty(strCharset) Then
-                    oMail.BodyEncoding = Encoding.GetEncoding(strCharset)
-                    oMail.SubjectEncoding = oMail.BodyEncoding
-                End If
+            Dim oMail As New MimeMessage
+            oMail.From.AddRange(InternetAddressList.Parse(From))
+            oMail.To.AddRange(InternetAddressList.Parse([To]))
+            If Not String.IsNullOrEmpty(Sender) Then oMail.Sender = MailboxAddress.Parse(Sender)
+            oMail.Subject = Subject
+            Dim oBody As TextPart
+            Dim strBody As String
+            Dim strCharset As String
+            If Not String.IsNullOrEmpty(HTMLBody) Then
+                oBody = New TextPart("html")
+                strBody = HTMLBody
+                strCharset = HTMLBodyPart.Charset
+            Else
+                oBody = New TextPart("plain")
+                strBody = TextBody
+                strCharset = TextBodyPart.Charset
+            End If
+            If String.IsNullOrEmpty(strCharset) Then strCharset = BodyPart.Charset
+            If String.IsNullOrEmpty(strCharset) Then
+                oBody.Text = strBody
+            Else
+                oBody.SetText(strCharset, strBody)
+            End If
+            oMail.Body = oBody
 
-                Dim oPort As Object = Configuration.GetSetting("smtpserverport")
-                Using oClient As New SmtpClient(CStr(Configuration.GetSetting("smtpserver")), If(oPort Is Nothing, 25, CInt(oPort)))
-                    oClient.EnableSsl = CBool(If(Configuration.GetSetting("smtpusessl"), False))
-                    Dim oTimeout As Object = Configuration.GetSetting("smtpconnectiontimeout")
-                    If oTimeout IsNot Nothing Then oClient.Timeout = CInt(oTimeout) * 1000
-                    If CInt(If(Configuration.GetSetting("smtpauthenticate"), 0)) = CdoProtocolsAuthentication.cdoBasic Then
-                        oClient.Credentials = New NetworkCredential(CStr(Configuration.GetSetting("sendusername")), CStr(Configuration.GetSetting("sendpassword")))
-                    End If
-                    oClient.Send(oMail)
-                End Using
+            Dim oPort As Object = Configuration.GetSetting("smtpserverport")
+            Dim bUseSSL As Boolean = CBool(If(Configuration.GetSetting("smtpusessl"), False))
+            Using oClient As New SmtpClient
+                Dim oTimeout As Object = Configuration.GetSetting("smtpconnectiontimeout")
+                If oTimeout IsNot Nothing Then oClient.Timeout = CInt(oTimeout) * 1000
+                oClient.Connect(CStr(Configuration.GetSetting("smtpserver")), If(oPort Is Nothing, 25, CInt(oPort)), If(bUseSSL, SecureSocketOptions.SslOnConnect, SecureSocketOptions.None))
+                If CInt(If(Configuration.GetSetting("smtpauthenticate"), 0)) = CdoProtocolsAuthentication.cdoBasic Then
+                    oClient.Authenticate(CStr(Configuration.GetSetting("sendusername")), CStr(Configuration.GetSetting("sendpassword")))
+                End If
+                oClient.Send(oMail)
+                oClient.Disconnect(True)
             End Using
         End Sub
     End Class

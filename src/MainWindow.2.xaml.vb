@@ -114,6 +114,7 @@ Partial Public Class MainWindow
                         End If
                     End If
                     If bSetLeftTop Then
+                        Me.WindowStartupLocation = WindowStartupLocation.Manual
                         Me.Left = Left
                         Me.Top = Top
                         Me.Width = Width

@@ -283,10 +283,13 @@ Partial Public Class MainWindow
             ' The array is sized to the decoded ranges checked below: group 0..2, A 0..40 and B
             ' 0..78.
             ReDim dateAnamneseMeldaVik(2, 40, 78)
+            ' Holds the matrix reader so the Finally below can close it after a failed row.
+            Dim drMatrix As OleDbDataReader = Nothing
             Try
                 If (cmd.Connection.State And ConnectionState.Open) = False Then cmd.Connection.Open()
                 Dim dr As OleDbDataReader
                 dr = cmd.ExecuteReader(CommandBehavior.Default)
+                drMatrix = dr
                 Dim lAnamneseMatrix_DateRecord(239) As Integer
                 Dim Anamnese As Integer
                 Dim IsIndexA As Integer = 0
@@ -521,6 +524,8 @@ Partial Public Class MainWindow
                 ProgressBar.IsIndeterminate = False
                 MsgBox(sMsg, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                 Exit Sub
+            Finally
+                If drMatrix IsNot Nothing Then drMatrix.Close()
             End Try
         End If
         Try
@@ -1254,7 +1259,7 @@ Partial Public Class MainWindow
                 Dim dr As OleDbDataReader
                 dr = cmd.ExecuteReader(CommandBehavior.Default)
                 While dr.Read = True
-                    lTreatmentIDMeldaVik = dr("LastTreatment")
+                    If Not IsDBNull(dr("LastTreatment")) Then lTreatmentIDMeldaVik = dr("LastTreatment")
                 End While
                 lTreatmentIDMeldaVik = lTreatmentIDMeldaVik + 1
                 dr.Close()
@@ -1474,7 +1479,9 @@ Partial Public Class MainWindow
                         sSQL = sSQL & ")"
                         cmd = New OleDbCommand(sSQL _
                                                , con)
-                        cmd.Parameters.AddWithValue("?", Strings.Mid(Strings.Replace(Medicijn.Dosage, "'", "**", 1, -1, CompareMethod.Binary), 1, 15))
+                        ' Cut at 16, so the "allergie gestopt" marker is stored whole and the
+                        ' history check finds "gestopt" in it on the next save.
+                        cmd.Parameters.AddWithValue("?", Strings.Mid(Strings.Replace(Medicijn.Dosage, "'", "**", 1, -1, CompareMethod.Binary), 1, 16))
                         cmd.ExecuteNonQuery()
                     Next
                 End If
@@ -1715,7 +1722,7 @@ Partial Public Class MainWindow
                         Dim dr As OleDbDataReader
                         dr = cmd.ExecuteReader(CommandBehavior.Default)
                         While dr.Read = True
-                            lTreatmentIDMeldaVik = dr("LastTreatment")
+                            If Not IsDBNull(dr("LastTreatment")) Then lTreatmentIDMeldaVik = dr("LastTreatment")
                         End While
                         lTreatmentIDMeldaVik = lTreatmentIDMeldaVik + 1
                         dr.Close()
@@ -1882,7 +1889,7 @@ Partial Public Class MainWindow
             Me.Focus()
         Catch ex As Exception
             Dim sMsg As String = "Opslaan van de anamnese in MeldaVik niet gelukt"
-            lblStatusBarAccesstext.Content = sMsg
+            lblPatientgegevens.Content = sMsg
             sMsg = sMsg & NewLine & NewLine & ex.Message
             MsgBox(sMsg, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
         Finally

@@ -91,6 +91,7 @@ Partial Public Class MainWindow
         sql = sql & "ORDER BY Treatment.TreatmentDate DESC, Treatment.Treatment_ID DESC"
 
         oleDbCmd = New OleDb.OleDbCommand(sql, con)
+        Dim rsData As OleDb.OleDbDataReader = Nothing
 
         Try
 
@@ -101,7 +102,7 @@ Partial Public Class MainWindow
             End If
 
             'execute the reader and get a OleDBDataReader object
-            Dim rsData As OleDb.OleDbDataReader = oleDbCmd.ExecuteReader(CommandBehavior.Default)
+            rsData = oleDbCmd.ExecuteReader(CommandBehavior.Default)
 
             Dim sDatumLaatsteVerslag As String = "-"
             Dim sPartnerName As String = "-"
@@ -458,6 +459,10 @@ Partial Public Class MainWindow
             CurrentPatient.ActivationUrl = "Geen database"
             Return Nothing
 
+        Finally
+            ' A row that fails to read leaves the reader open; it is closed here so the shared
+            ' connection can run the next command.
+            If rsData IsNot Nothing Then rsData.Close()
         End Try
 
         Try
@@ -595,7 +600,7 @@ Partial Public Class MainWindow
                 End If
 
                 'execute the reader and get a OleDBDataReader object
-                Dim rsData As OleDb.OleDbDataReader = oleDbCmd.ExecuteReader(CommandBehavior.Default)
+                rsData = oleDbCmd.ExecuteReader(CommandBehavior.Default)
 
                 Dim sPracticeSpecific_4 As String = String.Empty
 
@@ -628,9 +633,10 @@ Partial Public Class MainWindow
                         ' eight.
                         Dim s() As String = sPracticeSpecific_4.Split(vbCrLf.ToCharArray)
                         If UBound(s) > 2 Then
-                            ' Only a first line of exactly "TRUE" makes this field supply the
-                            ' mail settings, and that choice also turns SSL on.
-                            If s(0).ToString = "TRUE" Then
+                            ' Only a first line of exactly "TRUE", with the five lines read
+                            ' below present, makes this field supply the mail settings, and
+                            ' that choice also turns SSL on.
+                            If UBound(s) >= 8 AndAlso s(0).ToString = "TRUE" Then
                                 bExtraDataUsed = True
                                 Practice_E_Mail_SMTPServer = s(2).ToString
                                 Practice_E_Mail_SMTPServerPort = s(4).ToString()
@@ -638,10 +644,11 @@ Partial Public Class MainWindow
                                 Practice_E_Mail_SendPassword = s(8).ToString
                                 Practice_UseSSL = True
                             End If
-                            ' The eighth line can turn SSL on independently of the first line.
+                            ' The eighth line, when present, can turn SSL on independently of
+                            ' the first line.
                             ' Nothing here turns it off, so when neither flag is "TRUE" the
                             ' value taken from UseSSL stays.
-                            If s(14).ToString = "TRUE" Then Practice_UseSSL = True
+                            If UBound(s) >= 14 AndAlso s(14).ToString = "TRUE" Then Practice_UseSSL = True
                         End If
                     End If
                     ' Without usable settings in PracticeSpecific_4, the practice's own mail
@@ -784,6 +791,8 @@ Partial Public Class MainWindow
                 CurrentPatient.ActivationUrl = "Geen database"
                 Return Nothing
 
+            Finally
+                If rsData IsNot Nothing Then rsData.Close()
             End Try
 
             Dim bResult_Practice As Boolean = False

@@ -314,24 +314,24 @@ retry:
                     cmd_Dialog_Patiënten.Connection.Open()
                 End If
 
-                Dim Reader As OleDbDataReader
-                Reader = cmd_Dialog_Patiënten.ExecuteReader(CommandBehavior.Default)
-                Dim lstTarieven As New List(Of Tarief)
+                Using Reader As OleDbDataReader = cmd_Dialog_Patiënten.ExecuteReader(CommandBehavior.Default)
+                    Dim lstTarieven As New List(Of Tarief)
 
-                While Reader.Read
-                    Dim _tarief As New Tarief With {
-                        .Abbreviation_Dutch = CStr(Reader("Abbreviation_Dutch")),
-                        .Description_Dutch = CStr(Reader("Description_Dutch")),
-                        .TariffPrivate_ID = CInt(Reader("TariffPrivate_ID")),
-                        .Dosage = ""
+                    While Reader.Read
+                        Dim _tarief As New Tarief With {
+                            .Abbreviation_Dutch = CStr(Reader("Abbreviation_Dutch")),
+                            .Description_Dutch = CStr(Reader("Description_Dutch")),
+                            .TariffPrivate_ID = CInt(Reader("TariffPrivate_ID")),
+                            .Dosage = ""
+                        }
+                        lstTarieven.Add(_tarief)
+                    End While
+
+                    CurrentTarieven = New Tarieven With {
+                        .Tarief = lstTarieven
                     }
-                    lstTarieven.Add(_tarief)
-                End While
-
-                CurrentTarieven = New Tarieven With {
-                    .Tarief = lstTarieven
-                }
-                Reader.Close()
+                    Reader.Close()
+                End Using
 
             Catch ex As OleDbException
                 Dim strError As String = "Aantal recepten: de MeldaVik database kan niet worden geopend"
@@ -357,6 +357,8 @@ retry:
                 Exit Sub
             End Try
 
+            ' Holds the patient reader so the Finally below can close it after a failed row.
+            Dim readerPatienten As OleDbDataReader = Nothing
             Try
                 strSql = "Select "
                 strSql = strSql & "Patient_ID, "
@@ -525,6 +527,7 @@ retry:
                         reader = cmd_Dialog_Patiënten.ExecuteReader(CommandBehavior.Default)
 
                     End If
+                    readerPatienten = reader
 
                     ' gegevens patiënteninvullen
                     strCurrentText = String.Empty
@@ -713,7 +716,7 @@ retry:
                             strPatientADDR_PhoneNumber = Replace(strPatientADDR_PhoneNumber, "0031", "+31")
 
                             strPatientADDR_PhoneNumber = strPatientADDR_PhoneNumber.Trim
-                            If strPatientADDR_PhoneNumber.Substring(0, 2).Trim = "06" Then
+                            If Strings.Left(strPatientADDR_PhoneNumber, 2).Trim = "06" Then
                                 strPatientADDR_PhoneNumber = "+31" & strPatientADDR_PhoneNumber.Substring(1).Trim
                             End If
 
@@ -751,7 +754,7 @@ retry:
                             strPatientADDR_GSM = Replace(strPatientADDR_GSM, "0031", "+31")
 
                             strPatientADDR_GSM = strPatientADDR_GSM.Trim
-                            If strPatientADDR_GSM.Substring(0, 2).Trim = "06" Then
+                            If Strings.Left(strPatientADDR_GSM, 2).Trim = "06" Then
                                 strPatientADDR_GSM = "+31" & strPatientADDR_GSM.Substring(1).Trim
                             End If
 
@@ -890,6 +893,8 @@ retry:
                     If strCurrentText = String.Empty Then
                         lblPatientgegevens.Content = "Patiëntgegevens opvragen... niet geslaagd."
                         strPatienTimeOut = strPatienTimeOut & " "
+                        ' With no patient read, the single-patient view has nothing to show.
+                        If Not m_bOpenFromTabPoint Then GoTo my_exit
                     Else
                         If InStr(lblPatientgegevens.Content.ToString, "<error>") > 0 Then
                             If m_bOpenForCheckDate Then
@@ -914,7 +919,6 @@ retry:
                                 .Visibility = Visibility.Visible
                             End With
                             lbl_InformatieDatum_Exists.Visibility = Visibility.Hidden
-                            lbl_StatusPatient_Exists.Visibility = Visibility.Hidden
                         Else
                             iTel1 = 0
                             For Each _patient As Patient In CurrentPatienten
@@ -1118,18 +1122,22 @@ my_exit:
                 End If
 
                 If m_bOpenFromTabPoint Then
-                    With lbl_StatusPatient_Exists
-                        .Content = String.Format("De maximale geldigheidsduur van de anamnese is {0} {1}, de e-mail wordt verzonden als de anamnese ouder is dan {2}.", DelayTimeInMonths.ToString, IIf(DelayTimeInMonths <> 1, "maanden", "maand"), Format(DateAdd(DateInterval.Month, -DelayTimeInMonths, Now), "dd/MM/yyyy"))
-                        .Visibility = Visibility.Visible
-                    End With
-                    With lbl_InformatieDatum_Exists
-                        .Content = String.Format("Alléén als een verstuurde e-mail ouder is dan {0} {1} wordt de e-mail opnieuw verzonden, dus als de e-mail ouder is dan {2}.", DelayTimeInMonths_EMail.ToString, IIf(DelayTimeInMonths_EMail <> 1, "weken", "week"), Format(DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now), "dd/MM/yyyy"))
-                        .Visibility = Visibility.Visible
-                    End With
-                    With lbl_URL_Exists
-                        .Content = "Afwijken van deze regel kan door al dan niet vinken van de regel."
-                        .Visibility = Visibility.Visible
-                    End With
+                    ' The rule texts replace the list's own labels only when patients were found and
+                    ' the connections worked; otherwise those labels say why the list is empty.
+                    If CurrentPatienten.Count > 0 And Not blnNoDatabase Then
+                        With lbl_StatusPatient_Exists
+                            .Content = String.Format("De maximale geldigheidsduur van de anamnese is {0} {1}, de e-mail wordt verzonden als de anamnese ouder is dan {2}.", DelayTimeInMonths.ToString, IIf(DelayTimeInMonths <> 1, "maanden", "maand"), Format(DateAdd(DateInterval.Month, -DelayTimeInMonths, Now), "dd/MM/yyyy"))
+                            .Visibility = Visibility.Visible
+                        End With
+                        With lbl_InformatieDatum_Exists
+                            .Content = String.Format("Alléén als een verstuurde e-mail ouder is dan {0} {1} wordt de e-mail opnieuw verzonden, dus als de e-mail ouder is dan {2}.", DelayTimeInMonths_EMail.ToString, IIf(DelayTimeInMonths_EMail <> 1, "weken", "week"), Format(DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now), "dd/MM/yyyy"))
+                            .Visibility = Visibility.Visible
+                        End With
+                        With lbl_URL_Exists
+                            .Content = "Afwijken van deze regel kan door al dan niet vinken van de regel."
+                            .Visibility = Visibility.Visible
+                        End With
+                    End If
                     lblSendMail_Serial.Content = "Geselecteerde e-mail verzenden"
                     RibbonTab_Start.Visibility = Visibility.Hidden
                     Ribbon.IsMinimized = True
@@ -1159,6 +1167,7 @@ my_exit:
                 MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                 Exit Sub
             Finally
+                If readerPatienten IsNot Nothing Then readerPatienten.Close()
                 ProgressBar.Visibility = Visibility.Hidden
                 ProgressBar.Width = "0"
                 ProgressBar.IsIndeterminate = False

@@ -356,7 +356,7 @@ Partial Public Class MainWindow
 
                     ' The month warning applies only when the anamnesis date parses. The e-mail
                     ' warning is used only when it does not.
-                    If Date.TryParse(CurrentPatient.AnamneseDatum_Drasatra, dLastSend) Then
+                    If Date.TryParse(cPatient.AnamneseDatum_Drasatra, dLastSend) Then
                         ' A warning is shown when the last anamnesis falls within the last
                         ' DelayTimeInMonths months.
                         If dLastSend > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now) Then
@@ -381,7 +381,7 @@ Partial Public Class MainWindow
                         ' This interval is counted in weeks, using DelayTimeInMonths_EMail as the
                         ' number of weeks. It applies only when the patient reports a received
                         ' e-mail with a parseable date.
-                        If CurrentPatient.EMailToRecieved() AndAlso Date.TryParse(CurrentPatient.EMail_HasBeenRecieved, dLastSend) AndAlso dLastSend > DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now) Then
+                        If cPatient.EMailToRecieved() AndAlso Date.TryParse(cPatient.EMail_HasBeenRecieved, dLastSend) AndAlso dLastSend > DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now) Then
                             strSendMsg = String.Format("De huidige instelling voor NIET opnieuw verzenden is {0} {1}.", DelayTimeInMonths_EMail.ToString(), IIf(DelayTimeInMonths_EMail <> 1, "weken", "week")) & Environment.NewLine & Environment.NewLine
                             If (DelayTimeInMonths_EMail - DateDiff(DateInterval.WeekOfYear, dLastSend, Now)) = 1 Then
                                 strSendMsg += "De e-mail is nog " & CStr(DelayTimeInMonths_EMail - DateDiff(DateInterval.WeekOfYear, dLastSend, Now)) & " week geldig tot "
@@ -400,7 +400,7 @@ Partial Public Class MainWindow
                 End Try
             End If
 
-            lblStatusBarAccesstext.Content = "Verzenden van e-mail aan " & CurrentPatient.Initials & " " & CurrentPatient.Aanschrijfnaam & "..."
+            lblStatusBarAccesstext.Content = "Verzenden van e-mail aan " & cPatient.Initials & " " & cPatient.Aanschrijfnaam & "..."
 
             Dim bSend As Boolean = False
 
@@ -413,11 +413,11 @@ Partial Public Class MainWindow
                 ' A result of Ok marks the patient as sent. If the flag already held "Ja", bSend
                 ' selects the HTML/TXT status text below.
                 If msgBoxResultEMailSend = MsgBoxResult.Ok Then
-                    If InStr(CurrentPatient.EMail_Verzonden, "Nee") <> 0 Then
-                        CurrentPatient.EMail_Verzonden = "Ja"
+                    If InStr(cPatient.EMail_Verzonden, "Nee") <> 0 Then
+                        cPatient.EMail_Verzonden = "Ja"
                         cPatient.EMail2Send = False
                         btnSendMail.IsEnabled = False
-                    ElseIf InStr(CurrentPatient.EMail_Verzonden, "Ja") <> 0 Then
+                    ElseIf InStr(cPatient.EMail_Verzonden, "Ja") <> 0 Then
                         cPatient.EMail2Send = False
                         btnSendMail.IsEnabled = False
                         bSend = True
@@ -428,15 +428,15 @@ Partial Public Class MainWindow
                     ' one.
                     If msgBoxResultEMailSend = MsgBoxResult.Cancel Or msgBoxResultEMailSend = MsgBoxResult.Abort Then
                         lblStatusBarAccesstext.Content = "Verzenden afgebroken"
-                        CurrentPatient.EMail_Verzonden = "Nee"
+                        cPatient.EMail_Verzonden = "Nee"
                         lbl_StatusPatient.Content = "E-mail is NIET verstuurd, e-mail server is niet beschikbaar"
                         Exit Sub
                     ElseIf msgBoxResultEMailSend = MsgBoxResult.Ignore Then
                         bAlwaysNotSend = True
-                        CurrentPatient.EMail_Verzonden = "Nee"
+                        cPatient.EMail_Verzonden = "Nee"
                         lbl_StatusPatient.Content = "E-mail is NIET verstuurd, ZorgMail niet beschikbaar"
                     Else
-                        CurrentPatient.EMail_Verzonden = "Nee"
+                        cPatient.EMail_Verzonden = "Nee"
                     End If
 
                 End If
@@ -446,14 +446,14 @@ Partial Public Class MainWindow
                     Else
                         lbl_StatusPatient.Content = "E-mail (TXT-volgende) is nu verstuurd, op " & FormatDateTime(Now, DateFormat.LongDate)
                     End If
-                ElseIf InStr(CurrentPatient.EMail_Verzonden, "Ja") <> 0 Then
+                ElseIf InStr(cPatient.EMail_Verzonden, "Ja") <> 0 Then
                     lbl_StatusPatient.Content = "E-mail is nu verstuurd, op " & FormatDateTime(Now, DateFormat.LongDate)
                 Else
                     lbl_StatusPatient.Content = "E-mail is NIET verstuurd"
                 End If
 
             Else
-                CurrentPatient.EMail_Verzonden = "Nee"
+                cPatient.EMail_Verzonden = "Nee"
                 lbl_StatusPatient.Content = "E-mail is NIET verstuurd, ZorgMail niet beschikbaar"
             End If
         Next

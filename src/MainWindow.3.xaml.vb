@@ -172,9 +172,9 @@ Partial Public Class MainWindow
                         End If
                         strWhere = strMijnCommand
                         If iOperator_ID > 0 Then
-                            ' Val reads only the leading number, so "345|Jansen" gives 345. This
-                            ' ID is used only for the window title.
-                            iPatient_ID_var = CInt(Val(strWhere))
+                            ' Val reads only the leading number of the first ID, so "345|Jansen"
+                            ' and "345 678" give 345. This ID is used only for the window title.
+                            iPatient_ID_var = CInt(Val(strWhere.Split(" "c)(0)))
                             iPos = strMijnCommand.IndexOf("|")
                             If iPos > -1 Then
                                 strName = Trim(strMijnCommand.Substring(iPos + 1))

@@ -114,13 +114,15 @@ Partial Public Class MainWindow
             ' State is a flag set, so the connection is opened only when the Open bit is clear.
             If (cmd.Connection.State And ConnectionState.Open) = 0 Then cmd.Connection.Open()
             If (cmd.Connection.State And ConnectionState.Open) Then
-                Dim dataReaderFile As OleDbDataReader = cmd.ExecuteReader(CommandBehavior.Default)
-                While dataReaderFile.Read()
-                    NewTreatment = dataReaderFile("LastTreatment")
-                End While
-                ' The new ID is one past the highest existing ID; a highest ID of 41 gives 42.
-                NewTreatment = NewTreatment + 1
-                dataReaderFile.Close()
+                Using dataReaderFile As OleDbDataReader = cmd.ExecuteReader(CommandBehavior.Default)
+                    While dataReaderFile.Read()
+                        ' An empty Treatment table gives NULL, and the first ID becomes 1.
+                        If Not IsDBNull(dataReaderFile("LastTreatment")) Then NewTreatment = dataReaderFile("LastTreatment")
+                    End While
+                    ' The new ID is one past the highest existing ID; a highest ID of 41 gives 42.
+                    NewTreatment = NewTreatment + 1
+                    dataReaderFile.Close()
+                End Using
             End If
 
             Query = "INSERT INTO Treatment(Treatment_ID, Patient_ID, Operator_ID, InvoicePrivateOnOperator_ID, InvoiceInsuranceOnOperator_ID, TreatmentDate, InvoicePrivate_ID, InvoiceInsurance_ID, Correction )"

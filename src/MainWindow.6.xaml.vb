@@ -227,6 +227,8 @@ Partial Public Class MainWindow
 					Mail.HTMLBody = Mail.HTMLBody & vbCrLf & "ACCOUNT ACTIVEREN(" & ActivePatient.ActivationUrl & ")"
 				ElseIf InStr(Mail.HTMLBody, "https://reminderurl/") <> 0 Then
 					Mail.HTMLBody = Replace(Mail.HTMLBody, "https://reminderurl/", ActivePatient.ReminderUrl)
+				ElseIf InStr(Mail.HTMLBody, "&lt;ANAMNESE INVULLEN&gt;") <> 0 Then
+					Mail.HTMLBody = Replace(Mail.HTMLBody, "&lt;ANAMNESE INVULLEN&gt;", ActivePatient.ReminderUrl)
 				ElseIf InStr(Mail.HTMLBody, "<ANAMNESE INVULLEN>") <> 0 Then
 					Mail.HTMLBody = Replace(Mail.HTMLBody, "<ANAMNESE INVULLEN>", ActivePatient.ReminderUrl)
 				ElseIf ActivePatient.ReminderUrl.Trim <> "" Then

@@ -79,6 +79,7 @@ Module RalveVioModule
     Private m_strURL_RalveVio_Api As String = String.Empty
     Private m_strURL_RalveVio_PracticeAdmin As String = String.Empty
     Friend Sub InitilizeAll()
+        Dim bHelpFileChecked As Boolean = False
         Try
             ' CreateSubKey makes the key when it is missing, so the settings below are read from
             ' an existing, possibly empty key. The message only shows when it returns Nothing.
@@ -159,8 +160,8 @@ Module RalveVioModule
             If rkMeldaVik IsNot Nothing Then
                 ' The help file name is appended straight to Exe_Directory, so that value must end
                 ' with a backslash.
-                If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup").GetValue("Exe_Directory") IsNot Nothing Then strHelpFile = My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup").GetValue("Exe_Directory").ToString() & "MeldaVikHelpDutch.chm"
-                If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "FormListPatientsLists").GetValue("UseSSL") IsNot Nothing AndAlso My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "FormListPatientsLists").GetValue("UseSSL").ToString().Trim() <> "" Then
+                If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup")?.GetValue("Exe_Directory") IsNot Nothing Then strHelpFile = My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup").GetValue("Exe_Directory").ToString() & "MeldaVikHelpDutch.chm"
+                If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "FormListPatientsLists")?.GetValue("UseSSL") IsNot Nothing AndAlso My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "FormListPatientsLists").GetValue("UseSSL").ToString().Trim() <> "" Then
                     ' Here the raw registry value goes to CBool, so a DWORD 0 gives False and any
                     ' other number gives True.
                     m_bUseSSL = CBool(My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "FormListPatientsLists").GetValue("UseSSL"))
@@ -171,6 +172,7 @@ Module RalveVioModule
             Else
                 MsgBox("Het pad van MeldaVik kan niet worden gevonden.", vbQuestion + vbMsgBoxSetForeground, "MeldaVik")
             End If
+            bHelpFileChecked = True
         Catch ex As Exception
             MsgBox("MainWindow_Loaded fout:" & Environment.NewLine & Environment.NewLine & ex.Message, vbInformation + vbMsgBoxSetForeground, "MeldaVik")
         Finally
@@ -178,12 +180,14 @@ Module RalveVioModule
             m_bIsLoading = False
         End Try
         ' The help file lookup is repeated outside the first Try, so m_strPathHelpFile is still
-        ' set when reading the settings above threw. Any error in this block is ignored.
+        ' set when reading the settings above threw. It is skipped when the first lookup ran. Any
+        ' error in this block is ignored.
         Try
+            If bHelpFileChecked Then Exit Try
             Dim rkMeldaVik As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath)
             Dim strHelpFile As String = String.Empty
             If rkMeldaVik IsNot Nothing Then
-                If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup").GetValue("Exe_Directory") IsNot Nothing Then strHelpFile = My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup").GetValue("Exe_Directory").ToString() & "MeldaVikHelpDutch.chm"
+                If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup")?.GetValue("Exe_Directory") IsNot Nothing Then strHelpFile = My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup").GetValue("Exe_Directory").ToString() & "MeldaVikHelpDutch.chm"
             End If
             If Dir(strHelpFile) <> "" Then
                 m_strPathHelpFile = strHelpFile
@@ -239,7 +243,7 @@ Module RalveVioModule
         Try
             ' Registry key names are case-insensitive, so "StartUp" and "Startup" open the same
             ' key.
-            If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "StartUp").GetValue("DatabaseNameAndDirectory") IsNot Nothing Then
+            If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "StartUp")?.GetValue("DatabaseNameAndDirectory") IsNot Nothing Then
                 ' The file extension picks the provider: ".accdb" uses the ACE provider, ".mdf"
                 ' uses SQL Server through SQLOLEDB, and anything else uses Jet 4.0.
                 If InStr(My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup").GetValue("DatabaseNameAndDirectory").ToString(), ".accdb") <> 0 Then
@@ -1037,12 +1041,12 @@ Module RalveVioModule
             ' requests in ShowWebsite_RalveVio.
             request__1.Timeout = 5000
             Using response As HttpWebResponse = TryCast(request__1.GetResponse(), HttpWebResponse)
-                response.Close()
                 If response.StatusCode = HttpStatusCode.OK Then
                     strResponseError = ""
                 Else
                     strResponseError = response.StatusDescription
                 End If
+                response.Close()
             End Using
         Catch ex As Exception
             strResponseError = "De geteste website voor inloggen '" & URL_RalveVio_Login & "' reageert niet." & Environment.NewLine & Environment.NewLine & ex.Message

@@ -3,7 +3,7 @@ Imports System.Windows.Media
 
 ''' <summary>
 ''' Settings window for the questionnaire service. URL changes are tested before they are kept. A
-''' failed test puts the module values back to the ones captured at load or reset.
+''' failed test puts the module values back to the ones they held before the test.
 ''' </summary>
 Public Class WindowSettings
 #Region "Fields"
@@ -98,6 +98,12 @@ Public Class WindowSettings
                 ' A failed save returns without closing, so the user can correct the value or
                 ' press Reset.
                 If SaveSettings() = False Then Return
+            Else
+                ' The changes are discarded, so the Closing handler does not ask again.
+                _IsDirty = False
+                _IsDirty_DelayTimeInMonths = False
+                _IsDirty_DelayTimeInMonths_EMail = False
+                _IsDirty_IsHTML = False
             End If
         End If
         Me.Close()
@@ -119,7 +125,9 @@ Public Class WindowSettings
 
         If _IsDirty Then
             ' The module values are assigned before the test runs. If the test reports an error,
-            ' they are rolled back to the load-time values.
+            ' they are rolled back to the values they held before, the last saved or load-time ones.
+            Dim strURL_RalveVio_Api As String = RalveVioModule.URL_RalveVio_Api
+            Dim strURL_RalveVio_PracticeAdmin As String = RalveVioModule.URL_RalveVio_PracticeAdmin
             RalveVioModule.URL_RalveVio_Api = txtURL_RalveVio_Api.Text.Trim
             RalveVioModule.URL_RalveVio_PracticeAdmin = txtURL_RalveVio_PracticeAdmin.Text.Trim
 
@@ -127,8 +135,8 @@ Public Class WindowSettings
             ' An empty result means the website answered correctly. Any other text is the error
             ' shown to the user.
             If strREsult <> "" Then
-                RalveVioModule.URL_RalveVio_Api = m_strURL_RalveVio_Api_Test
-                RalveVioModule.URL_RalveVio_PracticeAdmin = m_strURL_RalveVio_PracticeAdmin_Test
+                RalveVioModule.URL_RalveVio_Api = strURL_RalveVio_Api
+                RalveVioModule.URL_RalveVio_PracticeAdmin = strURL_RalveVio_PracticeAdmin
                 strREsult &= Environment.NewLine
                 strREsult &= Environment.NewLine
                 strREsult &= "Let op het exact juiste gebruik van hoofd- en kleine letters!"

@@ -81,11 +81,12 @@ Namespace Request
                 ' quietly and skips this block instead of throwing.
                 If DateTime.TryParse(AnamneseDatum, Anamnesedate) Then
                     If Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now) Then
-                        EMail2Send = If(Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now), True, False)
+                        EMail2Send = If(Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now), False, True)
                     Else
                         EMail2Send = True
                     End If
-                    If EMailToSent Then Return EMailToSent
+                    ' No e-mail is needed while the anamnese is still valid.
+                    If Not EMail2Send Then Return EMail2Send
                 End If
 
                 ' A parseable send date means send again only once it is older than
@@ -139,9 +140,9 @@ Namespace Request
                 Dim Anamnesedate As DateTime
                 If DateTime.TryParse(AnamneseDatum, Anamnesedate) Then
                     Dim Datechecked As Boolean
-                    Datechecked = If(Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths_EMail, Now), True, False)
+                    Datechecked = If(Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now), True, False)
                     If Datechecked Then
-                        EMailDescription = "Anamnese nog " & (DelayTimeInMonths + 1 - DateDiff(DateInterval.Month, Now, Anamnesedate)).ToString & " maanden geldig"
+                        EMailDescription = "Anamnese nog " & (DelayTimeInMonths + 1 - DateDiff(DateInterval.Month, Anamnesedate, Now)).ToString & " maanden geldig"
                     Else
                         EMailDescription = "Nieuwe anamnese (meer dan " & DelayTimeInMonths.ToString & " maanden oud)"
                     End If
@@ -157,7 +158,7 @@ Namespace Request
                         Return "E-mail geldig (" & DelayTimeInMonths_EMail.ToString & " weken)"
                     End If
                 ElseIf DateTime.TryParse(EMail_HasBeenRecieved, Anamnesedate) Then
-                    If Anamnesedate > DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now) Then
+                    If Anamnesedate < DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now) Then
                         Return "Uitnodiging (meer dan " & DelayTimeInMonths_EMail.ToString & " weken oud)"
                     Else
                         Return "Uitnodiging recent (" & DelayTimeInMonths_EMail.ToString & " weken)"

@@ -18,15 +18,14 @@ Partial Public Class MainWindow
 
 
     ''' <summary>
-    ''' Puts a backslash before every double quote and leaves all other characters as they are, so
-    ''' the result is one character longer for each quote. The replacement text is not scanned
-    ''' again, so a quote is never escaped twice. For the example in the comment below,
-    ''' c:\input_"\data"\bestand.dat becomes c:\input_\"\data\"\bestand.dat, which is two characters
-    ''' longer because it held two quotes.
+    ''' Doubles every backslash and puts a backslash before every double quote, so the text reads
+    ''' back the same from a JSON string. The replacement text is not scanned again, so nothing is
+    ''' escaped twice. For the example in the comment below, c:\input_"\data"\bestand.dat becomes
+    ''' c:\\input_\"\\data\"\\bestand.dat.
     ''' </summary>
     Private Function ReplaceQuotes(ByVal sString As String) As String
         ' Voorbeeld gebruik: ReplaceQuotes("c:\input_""\data""\bestand.dat")
-        Return Replace(sString, """", "\""")
+        Return Replace(Replace(sString, "\", "\\"), """", "\""")
     End Function
 
 End Class

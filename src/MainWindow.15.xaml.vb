@@ -102,6 +102,7 @@ Partial Public Class MainWindow
                 webPage.StartInfo.FileName = BrowserClient
                 webPage.StartInfo.Arguments = strWWW ' the page you want to open or link
                 webPage.Start()
+                webPage.Dispose()
                 ' This jumps past the inner Try and its Finally straight to eindezin. The outer
                 ' Finally then resets the status bar, because m_bWebView2Active is still False.
                 GoTo eindezin
@@ -139,7 +140,7 @@ Partial Public Class MainWindow
                 End If
                 Dim bFailed As Boolean = False
                 ' Set before the WebView2 attempts so that both Finally blocks see it. It is reset
-                ' to False only when every WebView2 initialisation fails.
+                ' to False when every WebView2 initialisation fails or a later step throws.
                 m_bWebView2Active = True
                 ' The existing WebView2 is reused only when its core exists and m_bWebView2Loaded
                 ' is True. Otherwise a new environment is created.
@@ -205,7 +206,6 @@ Partial Public Class MainWindow
                         Else
                             lblStatusBar_Browser.Content = "Browser explorer"
                         End If
-                        lblStatusBar_Browser.Content = "Browser Explorer"
                         imgStatusbar_BrowserStatus.Source = New BitmapImage(New Uri("Images/explorer_" & m_strExtraSmallImageSource & ".png", UriKind.Relative))
                     Catch ex As Exception
                         bFailed = True
@@ -242,7 +242,7 @@ Partial Public Class MainWindow
                         Try
                             ' Process.Start throws when no handler is registered for the
                             ' microsoft-edge: scheme, and the default browser is used instead.
-                            System.Diagnostics.Process.Start("microsoft-edge:" & strWWW)
+                            System.Diagnostics.Process.Start("microsoft-edge:" & strWWW)?.Dispose()
                             lblStatusBar_Browser.Content = "Edge in aparte browser"
                             imgStatusbar_BrowserStatus.Source = New BitmapImage(New Uri("Images/edge_" & m_strExtraSmallImageSource & ".png", UriKind.Relative))
                         Catch ex As Exception
@@ -257,16 +257,17 @@ Partial Public Class MainWindow
                             webPage.StartInfo.FileName = BrowserClient
                             webPage.StartInfo.Arguments = strWWW ' the page you want to open or link
                             webPage.Start()
+                            webPage.Dispose()
                         End If
+                        ' The page is shown outside this window, so these flags end False.
+                        m_bWebSiteVisible = False
+                        m_bWebView2Loaded = False
+                        ' Exit Sub still runs both Finally blocks. Because m_bWebView2Active is
+                        ' False by now, they restore the arrow cursor and hide the progress bar.
+                        ' When the old embedded browser shows the page, the navigation-button
+                        ' update below runs instead.
+                        Exit Sub
                     End If
-                    ' These flags end False here, even after the old embedded browser has shown
-                    ' the page.
-                    m_bWebSiteVisible = False
-                    m_bWebView2Loaded = False
-                    ' Exit Sub still runs both Finally blocks. Because m_bWebView2Active is False
-                    ' by now, they restore the arrow cursor and hide the progress bar. The
-                    ' navigation-button update below is skipped on this path.
-                    Exit Sub
                 Else
                     ' Navigate only starts the load. The CanGoBack and CanGoForward checks below
                     ' therefore reflect the history as it stands before this page arrives.
@@ -335,6 +336,8 @@ urlleeg:
 eindekoekoek:
 
             Catch ex As Exception
+                ' No navigation is under way, so both Finally blocks must restore the cursor.
+                m_bWebView2Active = False
                 MsgBox("ResetData_Patient ShowPien fout:" & System.Environment.NewLine & System.Environment.NewLine & ex.Message, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                 lblStatusBarAccesstext.Content = "Verbinden met de website van drasatra | dental niet gelukt."
             Finally

@@ -320,7 +320,11 @@ Partial Public Class MainWindow
             End If
             btnNext.Visibility = Windows.Visibility.Visible
 
-            lblStatusBarAccesstext.Content = "Verbonden met de website van drasatra | dental"
+            If e.IsSuccess Then
+                lblStatusBarAccesstext.Content = "Verbonden met de website van drasatra | dental"
+            Else
+                lblStatusBarAccesstext.Content = "Verbinden met de website van drasatra | dental. Navigatie niet gelukt"
+            End If
 
 
         Catch ex As Exception

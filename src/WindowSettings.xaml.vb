@@ -125,7 +125,7 @@ Public Class WindowSettings
 
         If _IsDirty Then
             ' The module values are assigned before the test runs. If the test reports an error,
-            ' they are rolled back to the values they held before, the last saved or load-time ones.
+            ' they are rolled back to the values held before this save.
             Dim strURL_RalveVio_Api As String = RalveVioModule.URL_RalveVio_Api
             Dim strURL_RalveVio_PracticeAdmin As String = RalveVioModule.URL_RalveVio_PracticeAdmin
             RalveVioModule.URL_RalveVio_Api = txtURL_RalveVio_Api.Text.Trim
@@ -214,8 +214,7 @@ Public Class WindowSettings
 #Region "Show communication with drasatra website"
     Private Sub WindowSettings_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
 
-        ' These become the baseline for Reset and the rollback values after a failed test. Only
-        ' the Api URL is trimmed here.
+        ' These become the baseline for Reset. Only the Api URL is trimmed here.
         m_strURL_RalveVio_Api_Test = URL_RalveVio_Api.Trim()
         m_strURL_RalveVio_PracticeAdmin_Test = URL_RalveVio_PracticeAdmin
 

@@ -1,10 +1,7 @@
-Imports QuareTix.MeldaVikEntities
 Imports System.Windows.Threading
-Imports System.Data.Entity
 Imports System.IO
 Imports ADODB
 Imports Microsoft.Win32
-Imports QuareTix.ProgressBarPage
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window

@@ -14,8 +14,6 @@ Imports System.Windows.Controls.Primitives
 Imports System.Windows.Navigation
 Imports System.Windows.Shapes
 Imports System.Windows.Media.Imaging
-Imports System.Printing
-Imports System.Printing.Interop
 Imports System.Drawing.Printing
 Imports System.Text
 Imports System.Security.Cryptography
@@ -23,7 +21,6 @@ Imports Newtonsoft
 Imports Newtonsoft.Json
 Imports System.Runtime.Remoting.Contexts
 Imports System.Windows.Documents.FixedPage
-Imports System.Windows.Xps.Packaging
 Imports System.Diagnostics
 Imports System.Windows.Threading
 Imports Microsoft.Web.WebView2.Core

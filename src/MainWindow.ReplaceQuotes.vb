@@ -4,7 +4,6 @@ Imports System.Math
 Imports System.Net.Mail
 Imports System.Drawing
 Imports System.Drawing.Printing
-Imports System.ServiceProcess
 Imports Microsoft.Win32
 Imports System.Windows.Media.Animation
 Imports System.Windows.Threading

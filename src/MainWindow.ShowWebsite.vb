@@ -5,7 +5,6 @@ Imports Microsoft.Web.WebView2.Core
 Imports System.Windows.Threading
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Serialization
-Imports System.Text.Json ' 'System.Web.Script.Serialization nuget library voor runtine versies lager dan .NET netwerk framework 4.7.2 (lagere versies worden niet meer ondersteund)
 Imports System.Net.Http
 Imports Microsoft.Web.WebView2
 Imports Microsoft.Web.WebView2.Wpf

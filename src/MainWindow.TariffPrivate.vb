@@ -8,13 +8,8 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Controls.Ribbon
 Imports Newtonsoft.Json
-Imports QuareTix.Extensions
 
-Imports QuareTix.GekoppeldeDienst
-Imports QuareTix.GekoppeldeDienst.GekoppeldeDienstXML
 Imports QuareTix.Request
-Imports QuareTix.Entities
-Imports QuareTix.Kas
 Imports System.Windows.Threading
 
 #End Region

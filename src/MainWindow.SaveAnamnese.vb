@@ -538,7 +538,7 @@ Partial Public Class MainWindow
             Dim colBehandeling As IEnumerable(Of Request.Behandeling)
             colBehandeling =
                 CurrentHistorie.Behandelingen.Where(
-                    Function(p) p.Item_TariffPrivate_ID = 5820).OrderByDescending(Function(p) p.Treatment_TreatmentDate).ThenByDescending(Function(p) p.Treatment_Treatment_ID)
+                    Function(p) p.Item_TariffPrivate_ID = TariffPrivate.Allergie_Nee).OrderByDescending(Function(p) p.Treatment_TreatmentDate).ThenByDescending(Function(p) p.Treatment_Treatment_ID)
             If colBehandeling.Count > 0 Then
                 dateABehandelingEerste = colBehandeling.First.Treatment_TreatmentDate
                 iAbehandelingEerste = colBehandeling.First.Treatment_Treatment_ID
@@ -548,7 +548,7 @@ Partial Public Class MainWindow
             End If
             colBehandeling =
                 CurrentHistorie.Behandelingen.Where(
-                    Function(p) p.Item_TariffPrivate_ID = 5821).OrderByDescending(Function(p) p.Treatment_TreatmentDate).ThenByDescending(Function(p) p.Treatment_Treatment_ID)
+                    Function(p) p.Item_TariffPrivate_ID = TariffPrivate.Allergie_Ja).OrderByDescending(Function(p) p.Treatment_TreatmentDate).ThenByDescending(Function(p) p.Treatment_Treatment_ID)
             If colBehandeling.Count > 0 Then
                 dateABehandellingExtra = colBehandeling.First.Treatment_TreatmentDate
                 iAbehandelingExtra = colBehandeling.First.Treatment_Treatment_ID
@@ -562,9 +562,9 @@ Partial Public Class MainWindow
             If lbl_Allergie.Content.ToString <> Allergie_NietBepaald Then
                 Dim lAllergieCurrent As Integer = 0
                 If lbl_Allergie.Content.ToString = Allergie_Ja Then
-                    lAllergieCurrent = 5821
+                    lAllergieCurrent = TariffPrivate.Allergie_Ja
                 ElseIf lbl_Allergie.Content.ToString = Allergie_Nee Then
-                    lAllergieCurrent = 5820
+                    lAllergieCurrent = TariffPrivate.Allergie_Nee
                 Else
                     lAllergieCurrent = 0
                 End If
@@ -575,17 +575,17 @@ Partial Public Class MainWindow
                     bIsItems(0) = True
                 Else
                     If iAbehandelingEerste < iAbehandelingExtra Then
-                        lAllergie = 5821
+                        lAllergie = TariffPrivate.Allergie_Ja
                     Else
                         If dateABehandelingEerste > dateABehandellingExtra And lbl_Allergie.Content.ToString = Allergie_Ja Then
-                            lAllergie = 5821
+                            lAllergie = TariffPrivate.Allergie_Ja
                             bIsItems(0) = True
                         Else
                             If dateABehandellingExtra > dateABehandelingEerste And lbl_Allergie.Content.ToString = Allergie_Nee Then
-                                lAllergie = 5820
+                                lAllergie = TariffPrivate.Allergie_Nee
                                 bIsItems(0) = True
                             Else
-                                lAllergie = 5820
+                                lAllergie = TariffPrivate.Allergie_Nee
                             End If
                         End If
                     End If
@@ -612,7 +612,7 @@ Partial Public Class MainWindow
                 For Each oMed As Request.Medicijn In CurrentMedicijn
                     lMedicatie = lMedicatie + 1
                     Dim bIsFound As Boolean = False
-                    Dim lTariefValue As Integer = 1100000
+                    Dim lTariefValue As Integer = TariffPrivate.Recept_Start
                     Dim oTariefMedication As New Request.Tarief
                     Dim sDescription As String = String.Empty
                     ' When no name matches, lTariefValue ends on the last in-range tariff met in
@@ -620,7 +620,7 @@ Partial Public Class MainWindow
                     ' two new names give 1100043 and 1100044. This relies on Tarief listing the range
                     ' in ascending order.
                     For Each tarief In CurrentTarieven.Tarief
-                        If tarief.TariffPrivate_ID > 1100000 And tarief.TariffPrivate_ID < 1199999 Then
+                        If tarief.TariffPrivate_ID > TariffPrivate.Recept_Start And tarief.TariffPrivate_ID < TariffPrivate.Recept_End Then
                             lTariefValue = tarief.TariffPrivate_ID
                             sDescription = Strings.Replace(oMed.Name.ToLower.Trim, "**", "'", 1, -1, CompareMethod.Binary)
                             If sDescription.Length > 60 Then sDescription = Strings.Mid(sDescription, 1, 60)
@@ -680,8 +680,8 @@ Partial Public Class MainWindow
             ' Nu moeten de overige medicijnen uit de behandeling historie verwerkt worden
             ' Bijvoorbeeld gestopt
             colBehandeling = From p In CurrentHistorie.Behandelingen
-                             Where p.Item_TariffPrivate_ID > 1100000 And
-                                   p.Item_TariffPrivate_ID < 1199999
+                             Where p.Item_TariffPrivate_ID > TariffPrivate.Recept_Start And
+                                   p.Item_TariffPrivate_ID < TariffPrivate.Recept_End
                              Order By p.Treatment_TreatmentDate Descending,
                                       p.Treatment_Treatment_ID Descending,
                                       p.Item_TariffPrivate_ID
@@ -809,11 +809,11 @@ Partial Public Class MainWindow
                 For Each oMed As Request.Allergie In CurrentAllergie
                     lAllergieAmountInsurance = lAllergieAmountInsurance + 1
                     Dim bIsFound As Boolean = False
-                    Dim lTariefValue As Integer = 1000000
+                    Dim lTariefValue As Integer = TariffPrivate.Allergie_Start
                     Dim oTariefMedication As New Request.Tarief
                     Dim sDescription As String = String.Empty
                     For Each tarief In CurrentTarieven.Tarief
-                        If tarief.TariffPrivate_ID > 1000000 And tarief.TariffPrivate_ID < 1099999 Then
+                        If tarief.TariffPrivate_ID > TariffPrivate.Allergie_Start And tarief.TariffPrivate_ID < TariffPrivate.Allergie_End Then
                             lTariefValue = tarief.TariffPrivate_ID
                             sDescription = Strings.Replace(oMed.Name.ToLower.Trim, "**", "'", 1, -1, CompareMethod.Binary)
                             If sDescription.Length > 60 Then sDescription = Strings.Mid(sDescription, 1, 60)
@@ -873,7 +873,7 @@ Partial Public Class MainWindow
                         tariefCovidMeldaVik.Clear()
                         Exit For
                     Else
-                        lTariefValue = 1200000 + lTariefValue
+                        lTariefValue = TariffPrivate.Covid_Start + lTariefValue
                         ' 1201998 is the highest ID below the range end of 1201999. Id_Major 20
                         ' gives 1202000 and is refused in the same way as a zero ID.
                         If lTariefValue > 1201998 Then
@@ -892,7 +892,7 @@ Partial Public Class MainWindow
                                     End If
                                 End If
                                 For Each tarief In CurrentTarieven.Tarief
-                                    If tarief.TariffPrivate_ID > 1200000 And tarief.TariffPrivate_ID < 1201999 Then
+                                    If tarief.TariffPrivate_ID > TariffPrivate.Covid_Start And tarief.TariffPrivate_ID < TariffPrivate.Covid_End Then
                                         If lTariefValue = tarief.TariffPrivate_ID Then
                                             bIsFound = True
                                             sDescription = Strings.Replace(oMed.Question.ToLower.Trim, "**", "'", 1, -1, CompareMethod.Binary)
@@ -941,8 +941,8 @@ Partial Public Class MainWindow
             End If
             Dim iAllergieIsStopped() As Integer = {0}
             colBehandeling = From p In CurrentHistorie.Behandelingen
-                             Where p.Item_TariffPrivate_ID > 1000000 And
-                                   p.Item_TariffPrivate_ID < 1099999
+                             Where p.Item_TariffPrivate_ID > TariffPrivate.Allergie_Start And
+                                   p.Item_TariffPrivate_ID < TariffPrivate.Allergie_End
                              Order By p.Treatment_TreatmentDate Descending,
                                       p.Treatment_Treatment_ID Descending,
                                       p.Item_TariffPrivate_ID
@@ -1034,37 +1034,37 @@ Partial Public Class MainWindow
             ' the listed count.
             Dim lSondeDrasatra As Integer = 0
             colBehandeling = From p In CurrentHistorie.Behandelingen
-                             Where p.Item_TariffPrivate_ID >= 5880 And
-                                   p.Item_TariffPrivate_ID <= 5881
+                             Where p.Item_TariffPrivate_ID >= TariffPrivate.Medicatie_Nee And
+                                   p.Item_TariffPrivate_ID <= TariffPrivate.Medicatie_Ja
                              Order By p.Treatment_TreatmentDate Descending,
                                       p.Treatment_Treatment_ID Descending,
                                       p.Item_TariffPrivate_ID
                              Select p
             If colBehandeling.Count > 0 Then
-                If colBehandeling.First.Item_TariffPrivate_ID = 5880 Then
+                If colBehandeling.First.Item_TariffPrivate_ID = TariffPrivate.Medicatie_Nee Then
                     If lMedicatie <> 0 Then
-                        lSondeDrasatra = 5881
+                        lSondeDrasatra = TariffPrivate.Medicatie_Ja
                         bIsItems(3) = True
                     End If
                 Else
                     If colBehandeling.First.Item_AmountElementSurfaces \ 10000000 <> lMedicatie Then
                         If lMedicatie = 0 Then
-                            lSondeDrasatra = 5880
+                            lSondeDrasatra = TariffPrivate.Medicatie_Nee
                         Else
-                            lSondeDrasatra = 5881
+                            lSondeDrasatra = TariffPrivate.Medicatie_Ja
                         End If
                         bIsItems(3) = True
                     End If
                 End If
             Else
                 If lMedicatie > 0 Then
-                    lSondeDrasatra = 5881
+                    lSondeDrasatra = TariffPrivate.Medicatie_Ja
                     bIsItems(3) = True
                 End If
             End If
             ' A flagged change with no medication always becomes 5880.
             If bIsItems(3) And lMedicatie = 0 Then      ' Medicatie verwijderd dus is er niet meer
-                lSondeDrasatra = 5880
+                lSondeDrasatra = TariffPrivate.Medicatie_Nee
             End If
             Dim lMTIMeldaVik As Integer = 0
             Dim lMTIDrasatra As Integer = 0
@@ -1078,36 +1078,36 @@ Partial Public Class MainWindow
                     lMTIDrasatra = CurrentPatient.MTI
                 End If
                 colBehandeling = From p In CurrentHistorie.Behandelingen
-                                 Where p.Item_TariffPrivate_ID >= 5870 And
-                                       p.Item_TariffPrivate_ID <= 5871
+                                 Where p.Item_TariffPrivate_ID >= TariffPrivate.MTI_Nee And
+                                       p.Item_TariffPrivate_ID <= TariffPrivate.MTI_Ja
                                  Order By p.Treatment_TreatmentDate Descending,
                                           p.Treatment_Treatment_ID Descending,
                                           p.Item_TariffPrivate_ID
                                  Select p
                 If colBehandeling.Count > 0 Then
-                    If colBehandeling.First.Item_TariffPrivate_ID = 5870 Then
+                    If colBehandeling.First.Item_TariffPrivate_ID = TariffPrivate.MTI_Nee Then
                         If lMTIDrasatra <> 0 Then
-                            lMTIMeldaVik = 5871
+                            lMTIMeldaVik = TariffPrivate.MTI_Ja
                             bIsItems(4) = True
                         End If
                     Else
                         If colBehandeling.First.Item_AmountElementSurfaces \ 10000000 <> lMTIDrasatra Then
                             If lMTIDrasatra = 0 Then
-                                lMTIMeldaVik = 5870
+                                lMTIMeldaVik = TariffPrivate.MTI_Nee
                             Else
-                                lMTIMeldaVik = 5871
+                                lMTIMeldaVik = TariffPrivate.MTI_Ja
                             End If
                             bIsItems(4) = True
                         End If
                     End If
                 Else
                     If lMTIDrasatra > 0 Then
-                        lMTIMeldaVik = 5871
+                        lMTIMeldaVik = TariffPrivate.MTI_Ja
                         bIsItems(4) = True
                     End If
                 End If
                 If bIsItems(4) And lMTIDrasatra = 0 Then     ' MTI verwijderd dus is er niet meer
-                    lMTIMeldaVik = 5870
+                    lMTIMeldaVik = TariffPrivate.MTI_Nee
                 End If
             End If
             Dim dateMisc As Date
@@ -1174,8 +1174,8 @@ Partial Public Class MainWindow
                     ' And binds tighter than Or, so this reads: same short date Or (both
                     ' remembered dates equal).
                     If dateMisc.ToShortDateString = dateAnamnese.ToShortDateString Or (m_dateLastAnamnesis = dateAnamnese) And m_dateLastMisc = dateMisc Then
-                        Dim col = CurrentHistorie.Behandelingen.Where(Function(p) p.Item_TariffPrivate_ID >= 5816 And
-                                                               p.Item_TariffPrivate_ID <= 5818).OrderByDescending(Function(p) p.Treatment_TreatmentDate).ThenByDescending(Function(p) p.Treatment_Treatment_ID).ThenBy(Function(p) p.Item_TariffPrivate_ID)
+                        Dim col = CurrentHistorie.Behandelingen.Where(Function(p) p.Item_TariffPrivate_ID >= TariffPrivate.Anamnese_Opgeslagen_Misc And
+                                                               p.Item_TariffPrivate_ID <= TariffPrivate.Anamnese_Opgeslagen_GeenWijzigen).OrderByDescending(Function(p) p.Treatment_TreatmentDate).ThenByDescending(Function(p) p.Treatment_Treatment_ID).ThenBy(Function(p) p.Item_TariffPrivate_ID)
                         If col.Count > 0 Then
 
                             If col.First.Treatment_TreatmentDate = dateAnamnese Then
@@ -1575,7 +1575,7 @@ Partial Public Class MainWindow
                 ' The 5880 item is always written with amount 10000000. 5881 carries the
                 ' medication count, so 3 medications give 30000000, which the compare divides by
                 ' 10000000 again.
-                If lSondeDrasatra = 5880 Then lMedicatie = 1
+                If lSondeDrasatra = TariffPrivate.Medicatie_Nee Then lMedicatie = 1
                 sSQL = sSQL & "," & lMedicatie * 10000000 ' Aantal elementen
                 sSQL = sSQL & "," & lSondeDrasatra
                 sSQL = sSQL & "," & 0
@@ -1596,7 +1596,7 @@ Partial Public Class MainWindow
                 sSQL = sSQL & lTreatmentIDMeldaVik
                 ' The 5870 item is always written with amount 10000000. 5871 carries lMTIDrasatra
                 ' times 10000000.
-                If lMTIMeldaVik = 5870 Then lMTIDrasatra = 1
+                If lMTIMeldaVik = TariffPrivate.MTI_Nee Then lMTIDrasatra = 1
                 sSQL = sSQL & "," & lMTIDrasatra * 10000000 ' Aantal elementen
                 sSQL = sSQL & "," & lMTIMeldaVik
                 sSQL = sSQL & "," & 0
@@ -1616,7 +1616,7 @@ Partial Public Class MainWindow
                 sSQL = sSQL & "VALUES ("
                 sSQL = sSQL & lTreatmentIDMeldaVik
                 sSQL = sSQL & "," & 10000000 ' Aantal elementen
-                sSQL = sSQL & "," & 5818 ' Informatie Anamnese verwijderd
+                sSQL = sSQL & "," & TariffPrivate.Anamnese_Opgeslagen_GeenWijzigen ' Informatie Anamnese verwijderd
                 sSQL = sSQL & "," & 0
                 sSQL = sSQL & "," & 0
                 sSQL = sSQL & "," & "''"
@@ -1634,12 +1634,12 @@ Partial Public Class MainWindow
                 ' neither did.
                 If sQuestionsOriginal = "" Then
                     If bIsItems(7) Then
-                        sSQL = sSQL & "," & 5817 ' Informatie Anamnese wijziging
+                        sSQL = sSQL & "," & TariffPrivate.Anamnese_Opgeslagen_Algemeen ' Informatie Anamnese wijziging
                     Else
-                        sSQL = sSQL & "," & 5818 ' Informatie Anamnese verwijderd en nee of leeg in MeldaVik (sQuestionsOriginal = "")
+                        sSQL = sSQL & "," & TariffPrivate.Anamnese_Opgeslagen_GeenWijzigen ' Informatie Anamnese verwijderd en nee of leeg in MeldaVik (sQuestionsOriginal = "")
                     End If
                 Else
-                    sSQL = sSQL & "," & 5817 ' Informatie Anamnese wijziging
+                    sSQL = sSQL & "," & TariffPrivate.Anamnese_Opgeslagen_Algemeen ' Informatie Anamnese wijziging
                 End If
                 sSQL = sSQL & "," & 0
                 sSQL = sSQL & "," & 0
@@ -1760,7 +1760,7 @@ Partial Public Class MainWindow
                     sSQL = sSQL & "VALUES ("
                     sSQL = sSQL & lTreatmentIDMeldaVik
                     sSQL = sSQL & "," & 10000000 ' Aantal elementen
-                    sSQL = sSQL & "," & 5819 ' Informatie Anamnese
+                    sSQL = sSQL & "," & TariffPrivate.Anamnese_Opgeslagen_Datum ' Informatie Anamnese
                     sSQL = sSQL & "," & 0
                     sSQL = sSQL & "," & 0
                     sSQL = sSQL & "," & "''"

@@ -169,12 +169,12 @@ Partial Public Class MainWindow
             ' other text gives 5078.
             If ActivePatient.ReminderUrl IsNot Nothing Then
                 If ActivePatient.ReminderUrl.Trim <> String.Empty Then
-                    Query &= 5078
+                    Query &= TariffPrivate.EMailVerzonden_NieuweAnamnese
                 Else
-                    Query &= 5077
+                    Query &= TariffPrivate.EMailVerzonden_Inschrijven
                 End If
             Else
-                Query &= 5077
+                Query &= TariffPrivate.EMailVerzonden_Inschrijven
             End If
             Query += ","
             Query &= 0

@@ -134,31 +134,31 @@ Partial Public Class MainWindow
                     ' history list.
                     Select Case CInt(rsData("TariffPrivate_ID"))
 
-                        Case 5077
+                        Case TariffPrivate.EMailVerzonden_Inschrijven
 
                             If dateAfspraakDentistDatum >= CDate(rsData("TreatmentDate")) Then Continue Do
                             dateAfspraakDentistDatum = CDate(rsData("TreatmentDate"))
                             Continue Do
 
-                        Case 5078
+                        Case TariffPrivate.EMailVerzonden_NieuweAnamnese
 
                             If dateAfspraakDatum >= CDate(rsData("TreatmentDate")) Then Continue Do
                             dateAfspraakDatum = CDate(rsData("TreatmentDate"))
                             Continue Do
 
-                        Case 5811
+                        Case TariffPrivate.Toestemming_Ja
 
                             If dateCovidDatum >= CDate(rsData("TreatmentDate")) Then Continue Do
                             dateCovidDatum = CDate(rsData("TreatmentDate"))
                             Continue Do
 
-                        Case 5812
+                        Case TariffPrivate.Toestemming_Nee
 
                             If dateAfspraakHygienistDatum >= CDate(rsData("TreatmentDate")) Then Continue Do
                             dateAfspraakHygienistDatum = CDate(rsData("TreatmentDate"))
                             Continue Do
 
-                        Case 5862
+                        Case TariffPrivate.Covid_A1
 
                             ' m_dateCovid_Last is reset to 1/1/1900 before the scan.
                             ' Only a row strictly newer than its current value sets it and
@@ -169,14 +169,14 @@ Partial Public Class MainWindow
                             m_lCovid_Current = 1
                             Continue Do
 
-                        Case 5863
+                        Case TariffPrivate.Covid_A2
 
                             If m_dateCovid_Last >= CDate(rsData("TreatmentDate")) Then Continue Do
                             m_dateCovid_Last = CDate(rsData("TreatmentDate"))
                             m_lCovid_Current = 2
                             Continue Do
 
-                        Case 5864
+                        Case TariffPrivate.Covid_B
 
                             If m_dateCovid_Last >= CDate(rsData("TreatmentDate")) Then Continue Do
                             m_dateCovid_Last = CDate(rsData("TreatmentDate"))
@@ -2583,7 +2583,7 @@ Partial Public Class MainWindow
                                     ' any other group stores 5825.
                                     If iCovid_TriageGroup = 0 Then
 
-                                        m_lCovid_Drasatra = 5822
+                                        m_lCovid_Drasatra = TariffPrivate.Covid_Drasatra_geen
 
                                         lblCovid_Value_Drasatra.Foreground = New SolidColorBrush(Colors.Red)
                                         sCovid_Value_Drasatra = "niet bepaald"
@@ -2633,7 +2633,7 @@ Partial Public Class MainWindow
 
                                         If iCovid_TriageGroup = 1 Then
 
-                                            m_lCovid_Drasatra = 5823
+                                            m_lCovid_Drasatra = TariffPrivate.Covid_Drasatra_A1
 
                                             sCovid_Value_Drasatra = "A1"
                                             If bDateExpired = False Then
@@ -2643,7 +2643,7 @@ Partial Public Class MainWindow
                                             End If
                                         ElseIf iCovid_TriageGroup = 2 Then
 
-                                            m_lCovid_Drasatra = 5824
+                                            m_lCovid_Drasatra = TariffPrivate.Covid_Drasatra_A2
 
                                             sCovid_Value_Drasatra = "A2"
                                             If bDateExpired = False Then
@@ -2654,7 +2654,7 @@ Partial Public Class MainWindow
                                             End If
                                         Else
 
-                                            m_lCovid_Drasatra = 5825
+                                            m_lCovid_Drasatra = TariffPrivate.Covid_Drasatra_B
 
                                             sCovid_Value_Drasatra = "B"
                                             If bDateExpired = False Then

@@ -34,7 +34,7 @@ Partial Public Class MainWindow
         ' An indeterminate bar is shown because the number of mails to send is not known in
         ' advance.
         ProgressBar.Visibility = Visibility.Visible
-        ProgressBar.Width = "150"
+        ProgressBar.Width = 150
         ProgressBar.IsIndeterminate = True
 
         For Each oPatient As Patient In CurrentPatienten
@@ -86,7 +86,7 @@ Partial Public Class MainWindow
         SetMailEnabled()
 
         ProgressBar.Visibility = Visibility.Hidden
-        ProgressBar.Width = "0"
+        ProgressBar.Width = 0
         ProgressBar.IsIndeterminate = False
 
         ' The summary mentions ZorgMail only when it was reported unavailable at least once.

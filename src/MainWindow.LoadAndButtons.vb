@@ -34,7 +34,7 @@ Partial Public Class MainWindow
         lblStatusBar_Browser.Visibility = Visibility.Hidden
         imgStatusbar_BrowserStatus.Visibility = Visibility.Hidden
         ProgressBar.IsIndeterminate = True
-        ProgressBar.Width = "150"
+        ProgressBar.Width = 150
         ProgressBar.Visibility = Visibility.Visible
         Mouse.OverrideCursor = Cursors.Wait
 
@@ -44,14 +44,14 @@ Partial Public Class MainWindow
         GridWebsite_Patient.Visibility = Visibility.Hidden
         Grid_ShowPatient_Single.Visibility = Visibility.Hidden
         ProgressBar.Visibility = Visibility.Hidden
-        ProgressBar.Width = "0"
+        ProgressBar.Width = 0
         ProgressBar.IsIndeterminate = False
         ProgressBar.IsIndeterminate = False
         RibbonApplicationMenuMenuItem_Save.IsEnabled = False
         RibbonTab_Tab_Start_Group_Save_RibbonButton_Save.IsEnabled = False
         m_bIsSaved = False
         RibbonTab_Tab_Start_Group_Save_RibbonButton_Save.Label = SaveResult_NotSaved
-        ProgressBar.Width = "0"
+        ProgressBar.Width = 0
         lblStatusBarAccesstext.Content = "Gereed"
 
         ' A stored value that CBool or CDbl cannot convert jumps to the Catch. The rest of the
@@ -152,7 +152,7 @@ Partial Public Class MainWindow
 
         ProgressBar.Visibility = Windows.Visibility.Hidden
         ProgressBar.IsIndeterminate = False
-        ProgressBar.Width = "0"
+        ProgressBar.Width = 0
         lblStatusBarAccesstext.Content = "Gereed"
 
         InitilizeAll()
@@ -288,7 +288,7 @@ Partial Public Class MainWindow
             GridWebsite_Patient.Visibility = Windows.Visibility.Hidden
             Grid_ShowPatient_Single.Visibility = Windows.Visibility.Hidden
             ProgressBar.Visibility = Windows.Visibility.Hidden
-            ProgressBar.Width = "0"
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             RibbonTab_Tab_Start_Group_Save_RibbonButton_Save.Visibility = Windows.Visibility.Hidden
             RibbonTab_Tab_Start_Group_Save.Visibility = Windows.Visibility.Hidden
@@ -324,7 +324,7 @@ Partial Public Class MainWindow
 
         lblStatusBarAccesstext.Content = "Verbinden met de website van drasatra | dental."
         ProgressBar.Visibility = Windows.Visibility.Visible
-        ProgressBar.Width = "150"
+        ProgressBar.Width = 150
         ProgressBar.IsIndeterminate = True
         ShowWebsite(True)
 

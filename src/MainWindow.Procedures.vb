@@ -302,18 +302,16 @@ Partial Public Class MainWindow
         'Navigation has either Succeeded or Failed
         Try
             If WebBrowserRalveVio.CanGoBack() = True Then
-                ' The integer converts to Boolean, where any non-zero value is True and 0 is
-                ' False.
-                btnPrevious.IsEnabled = 1
+                btnPrevious.IsEnabled = True
             Else
-                btnPrevious.IsEnabled = 0
+                btnPrevious.IsEnabled = False
             End If
             btnPrevious.Visibility = Windows.Visibility.Visible
 
             If WebBrowserRalveVio.CanGoForward() = True Then
-                btnNext.IsEnabled = 1
+                btnNext.IsEnabled = True
             Else
-                btnNext.IsEnabled = 0
+                btnNext.IsEnabled = False
             End If
             btnNext.Visibility = Windows.Visibility.Visible
 
@@ -329,10 +327,9 @@ Partial Public Class MainWindow
         Finally
             ' The Finally resets the cursor and progress bar even if updating the buttons throws.
             Mouse.OverrideCursor = Cursors.Arrow
-            ' Visibility value 1 is Hidden, so the bar keeps its layout slot. The string "0"
-            ' converts to a width of 0.
-            ProgressBar.Visibility = 1
-            ProgressBar.Width = "0"
+            ' Hidden, not Collapsed, so the bar keeps its layout slot.
+            ProgressBar.Visibility = Visibility.Hidden
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             lblStatusBarAccesstext.Foreground = New SolidColorBrush(Colors.Black)
             lblStatusBarAccesstext.FontWeight = FontWeights.Normal
@@ -340,15 +337,15 @@ Partial Public Class MainWindow
     End Sub
     Private Sub WebBrowserRalveVioOud_Navigated(ByVal sender As Object, ByVal e As System.Windows.Navigation.NavigationEventArgs) Handles WebBrowserRalveVioOud.Navigated
         If WebBrowserRalveVioOud.CanGoBack() = True Then
-            btnPrevious.IsEnabled = 1
+            btnPrevious.IsEnabled = True
         Else
-            btnPrevious.IsEnabled = 0
+            btnPrevious.IsEnabled = False
         End If
 
         If WebBrowserRalveVioOud.CanGoForward() = True Then
-            btnNext.IsEnabled = 1
+            btnNext.IsEnabled = True
         Else
-            btnNext.IsEnabled = 0
+            btnNext.IsEnabled = False
         End If
 
         ' User is already logged in
@@ -395,8 +392,8 @@ Partial Public Class MainWindow
 
         ' This is the same progress bar reset as after a WebView2 navigation, so both browsers
         ' leave the status bar alike.
-        ProgressBar.Visibility = 1
-        ProgressBar.Width = "0"
+        ProgressBar.Visibility = Visibility.Hidden
+        ProgressBar.Width = 0
         ProgressBar.IsIndeterminate = False
 
     End Sub

@@ -23,9 +23,9 @@ Partial Public Class MainWindow
         Dim sSQL As String = String.Empty
         lblPatientgegevens.Content = "Opslaan gegevens..."
         lblStatusBarAccesstext.Content = "Database openen... PostIt opvragen..."
-        ProgressBar.Width = "150"
-        ProgressBar.Visibility = 0
-        ProgressBar.Width = "150"
+        ProgressBar.Width = 150
+        ProgressBar.Visibility = Visibility.Visible
+        ProgressBar.Width = 150
         ProgressBar.IsIndeterminate = True
         ' Change flags, each gating one block of writes: 0 the allergy yes/no item, 1 medication,
         ' allergy and COVID-19 rows, 3 the 5880/5881 item, 4 the 5870/5871 item, 5 the 5818 item,
@@ -157,15 +157,15 @@ Partial Public Class MainWindow
             dr.Close()
         Catch exDb As OleDbException
             ' A failure here ends the save before any row is written, and the UI is put back to
-            ' idle (Visibility 1 is Hidden).
+            ' idle.
             Dim sMsg As String = "PostIt opvragen: de MeldaVik database met PostIt kan niet worden geopend"
             lblStatusBarAccesstext.Content = sMsg
             lblClickFirst.Content = sMsg
             lblPatientgegevens.Content = "<error>" & sMsg
-            lblPatientgegevens.Visibility = 0
+            lblPatientgegevens.Visibility = Visibility.Visible
             sMsg = sMsg & "." & NewLine & NewLine & exDb.Message
-            ProgressBar.Visibility = 1
-            ProgressBar.Width = "0"
+            ProgressBar.Visibility = Visibility.Hidden
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             MsgBox(sMsg, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
             Exit Sub
@@ -173,11 +173,11 @@ Partial Public Class MainWindow
             Dim sMsg As String = "PostIt opvragen: de MeldaVik database met PostIt kan niet worden geopend"
             lblStatusBarAccesstext.Content = sMsg
             lblPatientgegevens.Content = "<error>" & sMsg
-            lblPatientgegevens.Visibility = 0
+            lblPatientgegevens.Visibility = Visibility.Visible
             lblClickFirst.Content = sMsg
             sMsg = sMsg & "." & NewLine & NewLine & ex.Message
-            ProgressBar.Visibility = 1
-            ProgressBar.Width = "0"
+            ProgressBar.Visibility = Visibility.Hidden
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             MsgBox(sMsg, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
             Exit Sub
@@ -212,10 +212,10 @@ Partial Public Class MainWindow
             lblStatusBarAccesstext.Content = sMsg
             lblClickFirst.Content = sMsg
             lblPatientgegevens.Content = "<error>" & sMsg
-            lblPatientgegevens.Visibility = 0
+            lblPatientgegevens.Visibility = Visibility.Visible
             sMsg = sMsg & "." & NewLine & NewLine & exDb.Message
-            ProgressBar.Visibility = 1
-            ProgressBar.Width = "0"
+            ProgressBar.Visibility = Visibility.Hidden
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             MsgBox(sMsg, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
             Exit Sub
@@ -223,11 +223,11 @@ Partial Public Class MainWindow
             Dim sMsg As String = "Laatste anamnese wijziging opvragen: de MeldaVik database met patiënt kan niet worden geopend"
             lblStatusBarAccesstext.Content = sMsg
             lblPatientgegevens.Content = "<error>" & sMsg
-            lblPatientgegevens.Visibility = 0
+            lblPatientgegevens.Visibility = Visibility.Visible
             lblClickFirst.Content = sMsg
             sMsg = sMsg & "." & NewLine & NewLine & ex.Message
-            ProgressBar.Visibility = 1
-            ProgressBar.Width = "0"
+            ProgressBar.Visibility = Visibility.Hidden
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             MsgBox(sMsg, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
             Exit Sub
@@ -236,9 +236,9 @@ Partial Public Class MainWindow
         ' rows are written and flags 7 and 8 stay unset.
         If (lblAnamnese_Value.Content.ToString.Trim <> "") Then
             lblStatusBarAccesstext.Content = "Database openen... Anamnesevragen verzamelen..."
-            ProgressBar.Width = "150"
-            ProgressBar.Visibility = 0
-            ProgressBar.Width = "150"
+            ProgressBar.Width = 150
+            ProgressBar.Visibility = Visibility.Visible
+            ProgressBar.Width = 150
             ProgressBar.IsIndeterminate = True
             sSQL = "SELECT "
             sSQL = sSQL & "Treatment.Treatment_ID, "
@@ -505,10 +505,10 @@ Partial Public Class MainWindow
                 lblStatusBarAccesstext.Content = sMsg
                 lblClickFirst.Content = sMsg
                 lblPatientgegevens.Content = "<error>" & sMsg
-                lblPatientgegevens.Visibility = 0
+                lblPatientgegevens.Visibility = Visibility.Visible
                 sMsg = sMsg & "." & NewLine & NewLine & exDb.Message
-                ProgressBar.Visibility = 1
-                ProgressBar.Width = "0"
+                ProgressBar.Visibility = Visibility.Hidden
+                ProgressBar.Width = 0
                 ProgressBar.IsIndeterminate = False
                 MsgBox(sMsg, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                 Exit Sub
@@ -516,11 +516,11 @@ Partial Public Class MainWindow
                 Dim sMsg As String = "Anamnes opvragen: de MeldaVik database met Anamnesevragen kan niet worden geopend"
                 lblStatusBarAccesstext.Content = sMsg
                 lblPatientgegevens.Content = "<error>" & sMsg
-                lblPatientgegevens.Visibility = 0
+                lblPatientgegevens.Visibility = Visibility.Visible
                 lblClickFirst.Content = sMsg
                 sMsg = sMsg & "." & NewLine & NewLine & ex.Message
-                ProgressBar.Visibility = 1
-                ProgressBar.Width = "0"
+                ProgressBar.Visibility = Visibility.Hidden
+                ProgressBar.Width = 0
                 ProgressBar.IsIndeterminate = False
                 MsgBox(sMsg, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                 Exit Sub
@@ -1162,8 +1162,8 @@ Partial Public Class MainWindow
                         lblAnamnese_Date.Content = "gecontroleeerd, er zijn vandaag geen wijzigingen"
                     End If
                     lblStatusBarAccesstext.Content = "Gereed"
-                    ProgressBar.Visibility = 1
-                    ProgressBar.Width = "0"
+                    ProgressBar.Visibility = Visibility.Hidden
+                    ProgressBar.Width = 0
                     ProgressBar.IsIndeterminate = False
                     Me.Focus()
                     Exit Sub
@@ -1197,8 +1197,8 @@ Partial Public Class MainWindow
                                         lblAnamnese_Date.Content = "gecontroleeerd, er zijn vandaag geen wijzigingen"
                                     End If
                                     lblStatusBarAccesstext.Content = "Gereed"
-                                    ProgressBar.Visibility = 1
-                                    ProgressBar.Width = "0"
+                                    ProgressBar.Visibility = Visibility.Hidden
+                                    ProgressBar.Width = 0
                                     ProgressBar.IsIndeterminate = False
                                     Me.Focus()
                                     Exit Sub
@@ -1223,8 +1223,8 @@ Partial Public Class MainWindow
                                             lblAnamnese_Date.Content = "gecontroleeerd, er zijn vandaag geen wijzigingen"
                                         End If
                                         lblStatusBarAccesstext.Content = "Gereed"
-                                        ProgressBar.Visibility = 1
-                                        ProgressBar.Width = "0"
+                                        ProgressBar.Visibility = Visibility.Hidden
+                                        ProgressBar.Width = 0
                                         ProgressBar.IsIndeterminate = False
                                         Me.Focus()
                                         Exit Sub
@@ -1895,8 +1895,8 @@ Partial Public Class MainWindow
         Finally
             ' Finally also runs after the no-change Exit Sub, so the status reads Gereed even when
             ' nothing was saved.
-            ProgressBar.Visibility = 1
-            ProgressBar.Width = "0"
+            ProgressBar.Visibility = Visibility.Hidden
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             If lblPatientgegevens.Content.ToString <> "Opslaan van de anamnese in MeldaVik niet gelukt" Then
                 lblPatientgegevens.Content = "Opslaan gegevens... gereed"

@@ -127,7 +127,7 @@ Partial Public Class MainWindow
             lblPatientgegevens.Content = strError
             strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
             ProgressBar.Visibility = Visibility.Hidden
-            ProgressBar.Width = "0"
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
             Exit Sub
@@ -138,7 +138,7 @@ Partial Public Class MainWindow
             lblPatientgegevens.Content = strError
             strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
             ProgressBar.Visibility = Visibility.Hidden
-            ProgressBar.Width = "0"
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
             Exit Sub
@@ -148,7 +148,7 @@ Partial Public Class MainWindow
             lblStatusBarAccesstext.Content = "Database openen... stap connectie.."
             If Not m_bOpenFromTabPoint Then
                 ProgressBar.Visibility = Visibility.Visible
-                ProgressBar.Width = "150"
+                ProgressBar.Width = 150
                 ProgressBar.IsIndeterminate = True
             End If
             'Connectie openen
@@ -190,7 +190,7 @@ retry:
                         lblStartUP.Content = strError
                         lblPatientgegevens.Content = strError
                         ProgressBar.Visibility = Visibility.Hidden
-                        ProgressBar.Width = "0"
+                        ProgressBar.Width = 0
                         ProgressBar.IsIndeterminate = False
                         MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                         Exit Sub
@@ -204,7 +204,7 @@ retry:
                     lblStartUP.Content = strError
                     strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
                     ProgressBar.Visibility = Visibility.Hidden
-                    ProgressBar.Width = "0"
+                    ProgressBar.Width = 0
                     ProgressBar.IsIndeterminate = False
                     MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                     Exit Sub
@@ -222,7 +222,7 @@ retry:
                     lblPatientgegevens.Content = strError
                     strError = strError + "." & Environment.NewLine & Environment.NewLine & EX.Message
                     ProgressBar.Visibility = Visibility.Hidden
-                    ProgressBar.Width = "0"
+                    ProgressBar.Width = 0
                     ProgressBar.IsIndeterminate = False
                     MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                     Exit Sub
@@ -233,7 +233,7 @@ retry:
                     lblPatientgegevens.Content = strError
                     strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
                     ProgressBar.Visibility = Visibility.Hidden
-                    ProgressBar.Width = "0"
+                    ProgressBar.Width = 0
                     ProgressBar.IsIndeterminate = False
                     MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                     Exit Sub
@@ -257,7 +257,7 @@ retry:
                     lblPatientgegevens.Content = strError
                     strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
                     ProgressBar.Visibility = Visibility.Hidden
-                    ProgressBar.Width = "0"
+                    ProgressBar.Width = 0
                     ProgressBar.IsIndeterminate = False
                     MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                     Exit Sub
@@ -268,7 +268,7 @@ retry:
                     lblPatientgegevens.Content = strError
                     strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
                     ProgressBar.Visibility = Visibility.Hidden
-                    ProgressBar.Width = "0"
+                    ProgressBar.Width = 0
                     ProgressBar.IsIndeterminate = False
                     MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                     Exit Sub
@@ -278,7 +278,7 @@ retry:
                 Dim strError As String = "Database openen... de verbinding kan niet worden geopend. Aantal patiënten opvragen niet geslaagd"
                 lblStatusBarAccesstext.Content = strError
                 ProgressBar.Visibility = Visibility.Hidden
-                ProgressBar.Width = "0"
+                ProgressBar.Width = 0
                 ProgressBar.IsIndeterminate = False
                 MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                 Exit Sub
@@ -340,7 +340,7 @@ retry:
                 lblPatientgegevens.Content = strError
                 strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
                 ProgressBar.Visibility = Visibility.Hidden
-                ProgressBar.Width = "0"
+                ProgressBar.Width = 0
                 ProgressBar.IsIndeterminate = False
                 MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                 Exit Sub
@@ -351,7 +351,7 @@ retry:
                 lblPatientgegevens.Content = strError
                 strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
                 ProgressBar.Visibility = Visibility.Hidden
-                ProgressBar.Width = "0"
+                ProgressBar.Width = 0
                 ProgressBar.IsIndeterminate = False
                 MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                 Exit Sub
@@ -512,7 +512,7 @@ retry:
 
                         If iTeller > 0 Then
                             ProgressBar.Visibility = Visibility.Visible
-                            ProgressBar.Width = "150"
+                            ProgressBar.Width = 150
                             ProgressBar.IsIndeterminate = False
                             iTel = 0
                             ProgressBar.Maximum = iTeller
@@ -1151,7 +1151,7 @@ my_exit:
                 lblPatientgegevens.Content = strError
                 strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
                 ProgressBar.Visibility = Visibility.Hidden
-                ProgressBar.Width = "0"
+                ProgressBar.Width = 0
                 ProgressBar.IsIndeterminate = False
                 MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                 Exit Sub
@@ -1162,14 +1162,14 @@ my_exit:
                 lblPatientgegevens.Content = strError
                 strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
                 ProgressBar.Visibility = Visibility.Hidden
-                ProgressBar.Width = "0"
+                ProgressBar.Width = 0
                 ProgressBar.IsIndeterminate = False
                 MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
                 Exit Sub
             Finally
                 If readerPatienten IsNot Nothing Then readerPatienten.Close()
                 ProgressBar.Visibility = Visibility.Hidden
-                ProgressBar.Width = "0"
+                ProgressBar.Width = 0
                 ProgressBar.IsIndeterminate = False
                 lblStatusBarAccesstext.Content = "Gereed"
                 lblPatientgegevens.Foreground = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Colors.Black)
@@ -1185,7 +1185,7 @@ my_exit:
             lblPatientgegevens.Content = strError
             strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
             ProgressBar.Visibility = Visibility.Hidden
-            ProgressBar.Width = "0"
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
             Exit Sub
@@ -1196,7 +1196,7 @@ my_exit:
             lblPatientgegevens.Content = strError
             strError = strError + "." & Environment.NewLine & Environment.NewLine & ex.Message
             ProgressBar.Visibility = Visibility.Hidden
-            ProgressBar.Width = "0"
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             MsgBox(strError, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")
             Exit Sub
@@ -1204,7 +1204,7 @@ my_exit:
 
             ' StatusBar voor diegene wachten
             ProgressBar.Visibility = Visibility.Hidden
-            ProgressBar.Width = "0"
+            ProgressBar.Width = 0
             ProgressBar.IsIndeterminate = False
             elapsedSpan = DateTime.Now - dtStartDirect
 

@@ -31,9 +31,9 @@ Partial Public Class MainWindow
             ' Cleared at the start so that a failure before a browser is chosen still lets the
             ' Finally blocks restore the cursor and status bar.
             m_bWebView2Active = False
-            ProgressBar.Width = "150"
+            ProgressBar.Width = 150
             ProgressBar.Visibility = Visibility.Visible
-            ProgressBar.Width = "150"
+            ProgressBar.Width = 150
             ProgressBar.IsIndeterminate = True
             lblStatusBar_Browser.Visibility = Visibility.Visible
             lblStatusBar_Browser.Content = "Browser: openen..."
@@ -361,7 +361,7 @@ eindezin:
                 lblStatusBarAccesstext.Content = "Verbinden met de website van drasatra | dental. Gereed"
                 Mouse.OverrideCursor = Cursors.Arrow
                 ProgressBar.Visibility = Visibility.Hidden
-                ProgressBar.Width = "0"
+                ProgressBar.Width = 0
                 ProgressBar.IsIndeterminate = False
                 lblStatusBarAccesstext.Foreground = New SolidColorBrush(Colors.Black)
                 lblStatusBarAccesstext.FontWeight = FontWeights.Normal

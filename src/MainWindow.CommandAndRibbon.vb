@@ -148,7 +148,7 @@ Partial Public Class MainWindow
 
         Dim iPos As Integer
 
-        Dim iPatient_ID_var As Integer = 0
+        Dim iPatient_ID As Integer = 0
 
         Dim iOperator_ID As Integer = 0
 
@@ -174,7 +174,7 @@ Partial Public Class MainWindow
                         If iOperator_ID > 0 Then
                             ' Val reads only the leading number of the first ID, so "345|Jansen"
                             ' and "345 678" give 345. This ID is used only for the window title.
-                            iPatient_ID_var = CInt(Val(strWhere.Split(" "c)(0)))
+                            iPatient_ID = CInt(Val(strWhere.Split(" "c)(0)))
                             iPos = strMijnCommand.IndexOf("|")
                             If iPos > -1 Then
                                 strName = Trim(strMijnCommand.Substring(iPos + 1))
@@ -215,8 +215,8 @@ Partial Public Class MainWindow
 
         lblStartUP.Content = "Verbinding maken met de database..."
 
-        If iOperator_ID > 0 AndAlso iPatient_ID_var > 0 AndAlso strName.Trim <> "" Then
-            Me.Title = strName.Trim & " " & iPatient_ID_var.ToString & " - " & Me.Title
+        If iOperator_ID > 0 AndAlso iPatient_ID > 0 AndAlso strName.Trim <> "" Then
+            Me.Title = strName.Trim & " " & iPatient_ID.ToString & " - " & Me.Title
         End If
 
         ' Stored only after a successful parse. The settings handler reuses them to reload the
@@ -387,9 +387,9 @@ Partial Public Class MainWindow
                 Dim files() As String = Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\MeldaVik\Database Test\MeldaVikDocuments\", "MeldaVik - RalveVio.pdf")
 
                 If files.Length = 0 Then
-                    Dim strDelete As String = "Het bestand 'MeldaVik - RalveVio' is niet gevonden"
+                    Dim strMessage As String = "Het bestand 'MeldaVik - RalveVio' is niet gevonden"
 
-                    MessageBox.Show(Me, strDelete, CType(Application.Current.Resources("applicationTitle"), String), MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK)
+                    MessageBox.Show(Me, strMessage, CType(Application.Current.Resources("applicationTitle"), String), MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK)
                 Else
                     For Each strFile As String In files
 
@@ -400,9 +400,9 @@ Partial Public Class MainWindow
 
             Catch ex As Exception
 
-                Dim strDelete As String = "Het bestand 'MeldaVik - RalveVio' is niet gevonden" & Environment.NewLine & Environment.NewLine & ex.Message
+                Dim strMessage As String = "Het bestand 'MeldaVik - RalveVio' is niet gevonden" & Environment.NewLine & Environment.NewLine & ex.Message
 
-                MessageBox.Show(Me, strDelete, CType(Application.Current.Resources("applicationTitle"), String), MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK)
+                MessageBox.Show(Me, strMessage, CType(Application.Current.Resources("applicationTitle"), String), MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK)
 
             End Try
 

@@ -1032,7 +1032,7 @@ Partial Public Class MainWindow
             ' Of 5880 and 5881, only the newest item decides. A new item is written when a 5880 is
             ' followed by any medication, or when a 5881 count (amount \ 10000000) differs from
             ' the listed count.
-            Dim lSondeDrasatra As Integer = 0
+            Dim lMedicatieMeldaVik As Integer = 0
             colBehandeling = From p In CurrentHistorie.Behandelingen
                              Where p.Item_TariffPrivate_ID >= TariffPrivate.Medicatie_Nee And
                                    p.Item_TariffPrivate_ID <= TariffPrivate.Medicatie_Ja
@@ -1043,28 +1043,28 @@ Partial Public Class MainWindow
             If colBehandeling.Count > 0 Then
                 If colBehandeling.First.Item_TariffPrivate_ID = TariffPrivate.Medicatie_Nee Then
                     If lMedicatie <> 0 Then
-                        lSondeDrasatra = TariffPrivate.Medicatie_Ja
+                        lMedicatieMeldaVik = TariffPrivate.Medicatie_Ja
                         bIsItems(3) = True
                     End If
                 Else
                     If colBehandeling.First.Item_AmountElementSurfaces \ 10000000 <> lMedicatie Then
                         If lMedicatie = 0 Then
-                            lSondeDrasatra = TariffPrivate.Medicatie_Nee
+                            lMedicatieMeldaVik = TariffPrivate.Medicatie_Nee
                         Else
-                            lSondeDrasatra = TariffPrivate.Medicatie_Ja
+                            lMedicatieMeldaVik = TariffPrivate.Medicatie_Ja
                         End If
                         bIsItems(3) = True
                     End If
                 End If
             Else
                 If lMedicatie > 0 Then
-                    lSondeDrasatra = TariffPrivate.Medicatie_Ja
+                    lMedicatieMeldaVik = TariffPrivate.Medicatie_Ja
                     bIsItems(3) = True
                 End If
             End If
             ' A flagged change with no medication always becomes 5880.
             If bIsItems(3) And lMedicatie = 0 Then      ' Medicatie verwijderd dus is er niet meer
-                lSondeDrasatra = TariffPrivate.Medicatie_Nee
+                lMedicatieMeldaVik = TariffPrivate.Medicatie_Nee
             End If
             Dim lMTIMeldaVik As Integer = 0
             Dim lMTIDrasatra As Integer = 0
@@ -1575,9 +1575,9 @@ Partial Public Class MainWindow
                 ' The 5880 item is always written with amount 10000000. 5881 carries the
                 ' medication count, so 3 medications give 30000000, which the compare divides by
                 ' 10000000 again.
-                If lSondeDrasatra = TariffPrivate.Medicatie_Nee Then lMedicatie = 1
+                If lMedicatieMeldaVik = TariffPrivate.Medicatie_Nee Then lMedicatie = 1
                 sSQL = sSQL & "," & lMedicatie * 10000000 ' Aantal elementen
-                sSQL = sSQL & "," & lSondeDrasatra
+                sSQL = sSQL & "," & lMedicatieMeldaVik
                 sSQL = sSQL & "," & 0
                 sSQL = sSQL & "," & 0
                 If lMedicatie = 0 Then

@@ -104,16 +104,16 @@ Partial Public Class MainWindow
             'execute the reader and get a OleDBDataReader object
             rsData = oleDbCmd.ExecuteReader(CommandBehavior.Default)
 
-            Dim sDatumLaatsteVerslag As String = "-"
-            Dim sPartnerName As String = "-"
+            Dim sEMailNieuweAnamnese As String = "-"
+            Dim sEMailInschrijven As String = "-"
 
             ' 1/1/1900 marks "not found". Day and month are both 1, so it converts to the same
             ' date in day-first and month-first cultures, and the checks below compare against
             ' the same literal.
-            Dim dateAfspraakDatum As Date = "1/1/1900"
-            Dim dateAfspraakDentistDatum As Date = "1/1/1900"
-            Dim dateAfspraakHygienistDatum As Date = "1/1/1900"
-            Dim dateCovidDatum As Date = "1/1/1900"
+            Dim dateEMailNieuweAnamnese As Date = "1/1/1900"
+            Dim dateEMailInschrijven As Date = "1/1/1900"
+            Dim dateToestemmingNee As Date = "1/1/1900"
+            Dim dateToestemmingJa As Date = "1/1/1900"
 
             ' Reset to 0 before the scan. It only becomes 1, 2 or 3 when a 5862, 5863 or 5864
             ' row is newer than m_dateCovid_Last.
@@ -136,26 +136,26 @@ Partial Public Class MainWindow
 
                         Case TariffPrivate.EMailVerzonden_Inschrijven
 
-                            If dateAfspraakDentistDatum >= CDate(rsData("TreatmentDate")) Then Continue Do
-                            dateAfspraakDentistDatum = CDate(rsData("TreatmentDate"))
+                            If dateEMailInschrijven >= CDate(rsData("TreatmentDate")) Then Continue Do
+                            dateEMailInschrijven = CDate(rsData("TreatmentDate"))
                             Continue Do
 
                         Case TariffPrivate.EMailVerzonden_NieuweAnamnese
 
-                            If dateAfspraakDatum >= CDate(rsData("TreatmentDate")) Then Continue Do
-                            dateAfspraakDatum = CDate(rsData("TreatmentDate"))
+                            If dateEMailNieuweAnamnese >= CDate(rsData("TreatmentDate")) Then Continue Do
+                            dateEMailNieuweAnamnese = CDate(rsData("TreatmentDate"))
                             Continue Do
 
                         Case TariffPrivate.Toestemming_Ja
 
-                            If dateCovidDatum >= CDate(rsData("TreatmentDate")) Then Continue Do
-                            dateCovidDatum = CDate(rsData("TreatmentDate"))
+                            If dateToestemmingJa >= CDate(rsData("TreatmentDate")) Then Continue Do
+                            dateToestemmingJa = CDate(rsData("TreatmentDate"))
                             Continue Do
 
                         Case TariffPrivate.Toestemming_Nee
 
-                            If dateAfspraakHygienistDatum >= CDate(rsData("TreatmentDate")) Then Continue Do
-                            dateAfspraakHygienistDatum = CDate(rsData("TreatmentDate"))
+                            If dateToestemmingNee >= CDate(rsData("TreatmentDate")) Then Continue Do
+                            dateToestemmingNee = CDate(rsData("TreatmentDate"))
                             Continue Do
 
                         Case TariffPrivate.Covid_A1
@@ -292,9 +292,9 @@ Partial Public Class MainWindow
             ' Applies when the latest 5812 row is newer than the latest 5811 row, or when no
             ' 5811 row exists so that date stays at 1/1/1900. The patient is then shown as not
             ' consenting, and nothing is sent to the questionnaire service.
-            If dateAfspraakHygienistDatum <> CDate("1/1/1900") Then
+            If dateToestemmingNee <> CDate("1/1/1900") Then
 
-                If dateAfspraakHygienistDatum > dateCovidDatum Then
+                If dateToestemmingNee > dateToestemmingJa Then
 
                     CurrentPatient.StatusActivated = "n.v.t."
                     CurrentPatient.PatientStatus = "n.v.t."
@@ -320,7 +320,7 @@ Partial Public Class MainWindow
                         End With
 
                         With lbl_InformatieDatum_Exists
-                            .Content = "Datum afwijzing " & Format(dateAfspraakHygienistDatum, "dd/MM/yyyy")
+                            .Content = "Datum afwijzing " & Format(dateToestemmingNee, "dd/MM/yyyy")
                             .Visibility = Visibility.Visible
                         End With
 
@@ -383,34 +383,34 @@ Partial Public Class MainWindow
                 End If
             End If
 
-            If dateAfspraakDatum <> CDate("1/1/1900") Then
-                sDatumLaatsteVerslag = Format(dateAfspraakDatum, "dd/MM/yyyy")
+            If dateEMailNieuweAnamnese <> CDate("1/1/1900") Then
+                sEMailNieuweAnamnese = Format(dateEMailNieuweAnamnese, "dd/MM/yyyy")
             End If
 
-            If dateAfspraakDentistDatum <> CDate("1/1/1900") Then
-                sPartnerName = Format(dateAfspraakDentistDatum, "dd/MM/yyyy")
+            If dateEMailInschrijven <> CDate("1/1/1900") Then
+                sEMailInschrijven = Format(dateEMailInschrijven, "dd/MM/yyyy")
             End If
 
             ' The cutoff is Now minus DelayTimeInMonths months, and the 1/1/1900 marker never
             ' passes it. The middle branch applies only with m_bOpenFromTabPoint; it takes
             ' EMail_HasBeenSent from the 5077 date instead of the 5078 date.
-            If dateAfspraakDatum >= DateAdd(DateInterval.Month, -DelayTimeInMonths, Now) Then
-                CurrentPatient.EMail_HasBeenSent = sDatumLaatsteVerslag
+            If dateEMailNieuweAnamnese >= DateAdd(DateInterval.Month, -DelayTimeInMonths, Now) Then
+                CurrentPatient.EMail_HasBeenSent = sEMailNieuweAnamnese
                 CurrentPatient.EMail2Send = CurrentPatient.EMailToSent()
-                CurrentPatient.EMail_HasBeenRecieved = sPartnerName
+                CurrentPatient.EMail_HasBeenRecieved = sEMailInschrijven
                 CurrentPatient.EMailRecieved = CurrentPatient.EMailToRecieved()
 
-            ElseIf dateAfspraakDentistDatum >= DateAdd(DateInterval.Month, -DelayTimeInMonths, Now) And m_bOpenFromTabPoint Then
+            ElseIf dateEMailInschrijven >= DateAdd(DateInterval.Month, -DelayTimeInMonths, Now) And m_bOpenFromTabPoint Then
                 'bij open vanuit TabPoint
-                CurrentPatient.EMail_HasBeenSent = sPartnerName
+                CurrentPatient.EMail_HasBeenSent = sEMailInschrijven
                 CurrentPatient.EMail2Send = CurrentPatient.EMailToSent()
-                CurrentPatient.EMail_HasBeenRecieved = sPartnerName
+                CurrentPatient.EMail_HasBeenRecieved = sEMailInschrijven
                 CurrentPatient.EMailRecieved = CurrentPatient.EMailToRecieved()
 
             Else
-                CurrentPatient.EMail_HasBeenSent = sDatumLaatsteVerslag
+                CurrentPatient.EMail_HasBeenSent = sEMailNieuweAnamnese
                 CurrentPatient.EMail2Send = CurrentPatient.EMailToSent()
-                CurrentPatient.EMail_HasBeenRecieved = sPartnerName
+                CurrentPatient.EMail_HasBeenRecieved = sEMailInschrijven
                 CurrentPatient.EMailRecieved = CurrentPatient.EMailToRecieved()
 
             End If
@@ -2244,8 +2244,8 @@ Partial Public Class MainWindow
                                                 ' A missing QuestionId makes this integer conversion
                                                 ' throw, which ends the whole overview step in the
                                                 ' outer Catch.
-                                                Dim iTemp As Integer = CType(jInfoValue.SelectToken("QuestionId"), Integer)
-                                                lMatrix = GetMatrixMeldaVik(iTemp, iQuestionNr)
+                                                Dim iQuestionId As Integer = CType(jInfoValue.SelectToken("QuestionId"), Integer)
+                                                lMatrix = GetMatrixMeldaVik(iQuestionId, iQuestionNr)
 
                                                 ' Decodes lMatrix as page*1000000 + row*100 +
                                                 ' column. Example: 2000512 gives page 2, row 5,
@@ -2268,7 +2268,7 @@ Partial Public Class MainWindow
                                                 End If
 
                                                 Dim sAsaScore_Item As String = String.Empty
-                                                Dim iOrdinalNumber As Integer = GetOrdinalNumber(iTemp)
+                                                Dim iOrdinalNumber As Integer = GetOrdinalNumber(iQuestionId)
                                                 If sAnswer = "Ja" Then
                                                     sAsaScore_Item = CType(jInfoValue.SelectToken("AsaScore"), String)
 
@@ -2318,7 +2318,7 @@ Partial Public Class MainWindow
 
                                                 ' These six question ids also copy the raw answer to
                                                 ' the patient's PostIt fields.
-                                                Select Case iTemp
+                                                Select Case iQuestionId
                                                     Case 10101
                                                         CurrentPatient.PostIt_Klacht34 = sAnswer
                                                     Case 20101
@@ -2337,7 +2337,7 @@ Partial Public Class MainWindow
                                                                        .Page = iPageNr,
                                                                        .Kolom78 = iColumn,
                                                                        .Row40 = iRow,
-                                                                       .QuestionId = iTemp,
+                                                                       .QuestionId = iQuestionId,
                                                                        .Question = sQuestionDescription,
                                                                        .Answer = sAnswer,
                                                                        .AsaScore = sAsaScore_Item
@@ -2513,8 +2513,6 @@ Partial Public Class MainWindow
                                                             Dim bMajor As Boolean = True
                                                             Try
 
-                                                                Dim sUPN As String = sId
-
                                                                 ' The minor part is the digits after a dot in the Id
                                                                 ' text. "3.2" gives major 3 and minor 2 and is
                                                                 ' indented as a sub-question; "3" gives major 3 and
@@ -2523,8 +2521,8 @@ Partial Public Class MainWindow
                                                                 Dim regexMinor As New Regex("(?<=[\.])[0-9]+")
                                                                 iId_Major = Math.Floor(CType(jCovidValue.SelectToken("Id"), Decimal))
 
-                                                                If regexMinor.IsMatch(sUPN) Then
-                                                                    iId_Minor = regexMinor.Match(sUPN).Value
+                                                                If regexMinor.IsMatch(sId) Then
+                                                                    iId_Minor = regexMinor.Match(sId).Value
                                                                     bMajor = False
                                                                     sId = "    " & sId
                                                                 Else
@@ -2674,24 +2672,24 @@ Partial Public Class MainWindow
 
                                     'MTI berichten
                                     '-------------
-                                    Dim iNrOfMTIMessages = CType(JObject.Parse(sResponse).SelectToken("NrOfMtiMessages"), String)
+                                    Dim sNrOfMTIMessages = CType(JObject.Parse(sResponse).SelectToken("NrOfMtiMessages"), String)
 
                                     ' "0" with no anamnesis date is stored on the patient as
                                     ' "-1", which separates "not determined" from zero
                                     ' messages.
-                                    If iNrOfMTIMessages = "0" Then
+                                    If sNrOfMTIMessages = "0" Then
                                         If sAnamneseDate = "" Then
                                             lbl_MTI.Content = "MTI berichten: Niet bepaald"
-                                            iNrOfMTIMessages = "-1"
+                                            sNrOfMTIMessages = "-1"
                                         Else
-                                            lbl_MTI.Content = "MTI berichten:  " & iNrOfMTIMessages
+                                            lbl_MTI.Content = "MTI berichten:  " & sNrOfMTIMessages
                                         End If
                                     Else
 
-                                        lbl_MTI.Content = "MTI berichten:  " & iNrOfMTIMessages
-                                        CurrentPatient.MTI = iNrOfMTIMessages
+                                        lbl_MTI.Content = "MTI berichten:  " & sNrOfMTIMessages
+                                        CurrentPatient.MTI = sNrOfMTIMessages
                                     End If
-                                    CurrentPatient.MTI = iNrOfMTIMessages
+                                    CurrentPatient.MTI = sNrOfMTIMessages
 
                                     Dim sAllergie_Geen As String = CType(JObject.Parse(sResponse).SelectToken("AnesthesiaAllergy"), String)
 

@@ -234,9 +234,9 @@ Module RalveVioModule
             ' this runs before the Try.
             Dim iCurrentPosition As Integer = My.Application.MijnCommand.ToString().IndexOf("]")
             If iCurrentPosition > -1 Then
-                Dim iCurrentSoftwareTitle As String = Trim(My.Application.MijnCommand.ToString().Substring(2, iCurrentPosition - 2))
-                If iCurrentSoftwareTitle <> "" Then
-                    m_strRegistryPath = "Software\VB and VBA Program Settings\" & iCurrentSoftwareTitle & "\"
+                Dim strCurrentSoftwareTitle As String = Trim(My.Application.MijnCommand.ToString().Substring(2, iCurrentPosition - 2))
+                If strCurrentSoftwareTitle <> "" Then
+                    m_strRegistryPath = "Software\VB and VBA Program Settings\" & strCurrentSoftwareTitle & "\"
                 End If
             End If
         End If
@@ -952,9 +952,9 @@ Module RalveVioModule
             Dim strToken As String = String.Empty
             ' Step one gets a token from the access endpoint. Step two uses it to look up the
             ' practice by the AGB of CurrentPatient.
-            Dim request__1 = TryCast(WebRequest.Create($"{URL_RalveVio_Api}/access/Get?clientKey={clientKey}"), HttpWebRequest)
-            request__1.Method = "Get"
-            request__1.ContentLength = 0
+            Dim requestToken = TryCast(WebRequest.Create($"{URL_RalveVio_Api}/access/Get?clientKey={clientKey}"), HttpWebRequest)
+            requestToken.Method = "Get"
+            requestToken.ContentLength = 0
 
             Dim strResponseRalveVio As String = String.Empty
             Dim strResultRalveVio As String = String.Empty
@@ -962,7 +962,7 @@ Module RalveVioModule
             ' GetResponse throws a WebException for error status codes, so those end in the Catch
             ' below. The StatusDescription branches only see codes it does not throw on. These
             ' requests use the HttpWebRequest default timeout of 100 seconds.
-            Using response As HttpWebResponse = TryCast(request__1.GetResponse(), HttpWebResponse)
+            Using response As HttpWebResponse = TryCast(requestToken.GetResponse(), HttpWebResponse)
                 If response.StatusCode = HttpStatusCode.OK Then
                     Using reader = New StreamReader(response.GetResponseStream())
                         strResponseRalveVio = reader.ReadToEnd()
@@ -971,18 +971,18 @@ Module RalveVioModule
                     Dim oJsonObject As JObject = JObject.Parse(strResponseRalveVio)
                     strResultRalveVio = oJsonObject.SelectToken("Token")
                     strToken = strResultRalveVio
-                    Dim request__2 = TryCast(WebRequest.Create($"{URL_RalveVio_Api}/practice/get?practiceAgb={CurrentPatient.PracticeAgb}&token={strToken}"), HttpWebRequest)
-                    request__2.Method = "GET"
-                    request__2.ContentLength = 0
+                    Dim requestPractice = TryCast(WebRequest.Create($"{URL_RalveVio_Api}/practice/get?practiceAgb={CurrentPatient.PracticeAgb}&token={strToken}"), HttpWebRequest)
+                    requestPractice.Method = "GET"
+                    requestPractice.ContentLength = 0
 
-                    Using response__3 As HttpWebResponse = TryCast(request__2.GetResponse(), HttpWebResponse)
-                        If response__3.StatusCode = HttpStatusCode.OK Then
-                            Using reader As StreamReader = New StreamReader(response__3.GetResponseStream())
+                    Using responsePractice As HttpWebResponse = TryCast(requestPractice.GetResponse(), HttpWebResponse)
+                        If responsePractice.StatusCode = HttpStatusCode.OK Then
+                            Using reader As StreamReader = New StreamReader(responsePractice.GetResponseStream())
                                 strResponseRalveVio = reader.ReadToEnd()
                             End Using
 
                         Else
-                            strResponseError = response__3.StatusDescription
+                            strResponseError = responsePractice.StatusDescription
                         End If
 
                         If strResponseError = "" Then
@@ -1034,13 +1034,13 @@ Module RalveVioModule
         ' text, or an error message that names the login address.
         Dim strResponseError As String = String.Empty
         Try
-            Dim request__1 = TryCast(WebRequest.Create(url), HttpWebRequest)
-            request__1.Method = "GET"
-            request__1.ContentLength = 0
+            Dim request = TryCast(WebRequest.Create(url), HttpWebRequest)
+            request.Method = "GET"
+            request.ContentLength = 0
             ' Waits at most 5 seconds for the response, unlike the 100-second default of the
             ' requests in ShowWebsite_RalveVio.
-            request__1.Timeout = 5000
-            Using response As HttpWebResponse = TryCast(request__1.GetResponse(), HttpWebResponse)
+            request.Timeout = 5000
+            Using response As HttpWebResponse = TryCast(request.GetResponse(), HttpWebResponse)
                 If response.StatusCode = HttpStatusCode.OK Then
                     strResponseError = ""
                 Else

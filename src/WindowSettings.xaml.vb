@@ -7,8 +7,8 @@ Imports System.Windows.Media
 ''' </summary>
 Public Class WindowSettings
 #Region "Fields"
-    Private m_strURL_RalveVio_Api_Test As String
-    Private m_strURL_RalveVio_PracticeAdmin_Test As String
+    Private m_strURL_RalveVio_Api_Original As String
+    Private m_strURL_RalveVio_PracticeAdmin_Original As String
     Private m_bIsHTML As Boolean
     ''' <summary>
     ''' While set, the URL TextChanged handlers skip SetSaveEnabled, so SaveSettings can rewrite
@@ -215,11 +215,11 @@ Public Class WindowSettings
     Private Sub WindowSettings_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
 
         ' These become the baseline for Reset. Only the Api URL is trimmed here.
-        m_strURL_RalveVio_Api_Test = URL_RalveVio_Api.Trim()
-        m_strURL_RalveVio_PracticeAdmin_Test = URL_RalveVio_PracticeAdmin
+        m_strURL_RalveVio_Api_Original = URL_RalveVio_Api.Trim()
+        m_strURL_RalveVio_PracticeAdmin_Original = URL_RalveVio_PracticeAdmin
 
-        txtURL_RalveVio_Api.Text = m_strURL_RalveVio_Api_Test
-        txtURL_RalveVio_PracticeAdmin.Text = m_strURL_RalveVio_PracticeAdmin_Test
+        txtURL_RalveVio_Api.Text = m_strURL_RalveVio_Api_Original
+        txtURL_RalveVio_PracticeAdmin.Text = m_strURL_RalveVio_PracticeAdmin_Original
 
         chkOpenInSeparateWindow.IsChecked = OpenInSeparateWindow
 
@@ -279,14 +279,14 @@ Public Class WindowSettings
         Else
             ' The defaults go straight into the module without a test and become the new baseline
             ' for Reset.
-            m_strURL_RalveVio_Api_Test = URL_RalveVio_Api_Default
-            m_strURL_RalveVio_PracticeAdmin_Test = URL_RalveVio_PracticeAdmin_Default
+            m_strURL_RalveVio_Api_Original = URL_RalveVio_Api_Default
+            m_strURL_RalveVio_PracticeAdmin_Original = URL_RalveVio_PracticeAdmin_Default
 
-            URL_RalveVio_Api = m_strURL_RalveVio_Api_Test
-            URL_RalveVio_PracticeAdmin = m_strURL_RalveVio_PracticeAdmin_Test
+            URL_RalveVio_Api = m_strURL_RalveVio_Api_Original
+            URL_RalveVio_PracticeAdmin = m_strURL_RalveVio_PracticeAdmin_Original
 
-            txtURL_RalveVio_Api.Text = m_strURL_RalveVio_Api_Test
-            txtURL_RalveVio_PracticeAdmin.Text = m_strURL_RalveVio_PracticeAdmin_Test
+            txtURL_RalveVio_Api.Text = m_strURL_RalveVio_Api_Original
+            txtURL_RalveVio_PracticeAdmin.Text = m_strURL_RalveVio_PracticeAdmin_Original
 
             ' The module's IsHTML is not changed by Reset. Checking its radio button undoes an
             ' unsaved HTML/Text choice through the Checked handler.
@@ -333,7 +333,7 @@ Public Class WindowSettings
 
         ' Reset is enabled when either URL text differs from the baseline captured at load or
         ' reset.
-        If txtURL_RalveVio_Api.Text.Trim = m_strURL_RalveVio_Api_Test And txtURL_RalveVio_PracticeAdmin.Text.Trim = m_strURL_RalveVio_PracticeAdmin_Test Then
+        If txtURL_RalveVio_Api.Text.Trim = m_strURL_RalveVio_Api_Original And txtURL_RalveVio_PracticeAdmin.Text.Trim = m_strURL_RalveVio_PracticeAdmin_Original Then
             btnReset.IsEnabled = False
         Else
             btnReset.IsEnabled = True

@@ -19,7 +19,7 @@ Public Class WindowWebSite
     ''' Runs after every navigation, as the underlying browser object may not exist before the first
     ''' one.
     ''' </summary>
-    Private Sub WebBrowserLoginIn_Navigated(sender As Object, e As NavigationEventArgs) Handles WebBrowserWebSite.Navigated
+    Private Sub WebBrowserWebSite_Navigated(sender As Object, e As NavigationEventArgs) Handles WebBrowserWebSite.Navigated
         HideScriptErrors(WebBrowserWebSite, True)
     End Sub
     Private Sub HideScriptErrors(wb As WebBrowser, Hide As Boolean)

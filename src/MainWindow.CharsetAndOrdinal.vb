@@ -42,9 +42,7 @@ Partial Public Class MainWindow
     ''' Encodes with FromCharset, then decodes those same bytes as ToCharset.
     ''' </summary>
     Private Function AlterCharset(Str As String, FromCharset As String, ToCharset As String) As String
-        Dim Bytes As Byte() = StringToBytes(Str, FromCharset)
-        Dim Result As String = BytesToString(Bytes, ToCharset)
-        Return Result
+        Return BytesToString(StringToBytes(Str, FromCharset), ToCharset)
     End Function
 
     Private Function GetOrdinalNumber(lAnamnesisMatrixRalveVio As Integer) As Integer

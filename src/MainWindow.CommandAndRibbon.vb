@@ -120,11 +120,11 @@ Partial Public Class MainWindow
         lblSendMail_Exists.Visibility = Visibility.Hidden
         btnSendMail_Serial.Visibility = Visibility.Hidden
 
-        Dim strMijnCommand As String = Trim(My.Application.MijnCommand.ToString)
+        Dim strMijnCommand As String = Trim(My.Application.MijnCommand)
 
         Dim strError As String = "Geen geldig patiëntnummer bij opstarten." & Environment.NewLine & Environment.NewLine & ApplicationTitle & " Is alleen op te starten vanuit MeldaVik."
 
-        If Trim(My.Application.MijnCommand.ToString) <> "" Then
+        If strMijnCommand <> "" Then
             ' This exact command returns False without showing any message.
             If strMijnCommand.Trim = "[MeldaVik] (0) 000000" Then
                 Exit Function
@@ -236,10 +236,7 @@ Partial Public Class MainWindow
         ' pulls the ribbon up over that empty band.
         Dim dMargin As Double = -Me.RibbonQuickAccessToolBar.ActualHeight
 
-        Dim dThickNess As Thickness
-        dThickNess = New Thickness(0, dMargin, 0, 0)
-
-        Me.Ribbon.Margin = dThickNess
+        Me.Ribbon.Margin = New Thickness(0, dMargin, 0, 0)
 
         Me.RibbonQuickAccessToolBar.Visibility = Visibility.Hidden
 

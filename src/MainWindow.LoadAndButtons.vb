@@ -15,7 +15,7 @@ Partial Public Class MainWindow
 
         ' A command line without "@" shows the startup overlay above the other content. With "@"
         ' the window opens minimized as a check-date run.
-        If Microsoft.VisualBasic.Trim(My.Application.MijnCommand.ToString()).IndexOf("@") = -1 Then
+        If Trim(My.Application.MijnCommand).IndexOf("@") = -1 Then
             lblStartUP.Visibility = Visibility.Visible
             System.Windows.Controls.Panel.SetZIndex(lblStartUP, 1)
         Else
@@ -46,7 +46,6 @@ Partial Public Class MainWindow
         ProgressBar.Visibility = Visibility.Hidden
         ProgressBar.Width = 0
         ProgressBar.IsIndeterminate = False
-        ProgressBar.IsIndeterminate = False
         RibbonApplicationMenuMenuItem_Save.IsEnabled = False
         RibbonTab_Tab_Start_Group_Save_RibbonButton_Save.IsEnabled = False
         m_bIsSaved = False
@@ -66,20 +65,20 @@ Partial Public Class MainWindow
                 Dim Width As Double = 0
                 Dim Height As Double = 0
                 Dim subkey = My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio")
-                If My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio").GetValue("IsMaximized") IsNot Nothing Then
-                    m_bIsMaximized = CBool(My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio").GetValue("IsMaximized").ToString())
+                If subkey.GetValue("IsMaximized") IsNot Nothing Then
+                    m_bIsMaximized = CBool(subkey.GetValue("IsMaximized").ToString())
                 End If
-                If My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio").GetValue("Left") IsNot Nothing Then
-                    Left = CDbl(My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio").GetValue("Left").ToString())
+                If subkey.GetValue("Left") IsNot Nothing Then
+                    Left = CDbl(subkey.GetValue("Left").ToString())
                 End If
-                If My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio").GetValue("Top") IsNot Nothing Then
-                    Top = CDbl(My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio").GetValue("Top").ToString())
+                If subkey.GetValue("Top") IsNot Nothing Then
+                    Top = CDbl(subkey.GetValue("Top").ToString())
                 End If
-                If My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio").GetValue("Width") IsNot Nothing Then
-                    Width = CDbl(My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio").GetValue("Width").ToString())
+                If subkey.GetValue("Width") IsNot Nothing Then
+                    Width = CDbl(subkey.GetValue("Width").ToString())
                 End If
-                If My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio").GetValue("Height") IsNot Nothing Then
-                    Height = CDbl(My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio").GetValue("Height").ToString())
+                If subkey.GetValue("Height") IsNot Nothing Then
+                    Height = CDbl(subkey.GetValue("Height").ToString())
                 End If
                 If Width > 0 And Height > 0 Then
                     Dim bSetLeftTop As Boolean = False
@@ -206,13 +205,9 @@ Partial Public Class MainWindow
         Mouse.OverrideCursor = Cursors.Arrow
         ' Failures to activate or focus the window are ignored so loading still finishes.
         Try
-        Finally
-
-            Try
-                Activate()
-                Focus()
-            Catch ex As Exception
-            End Try
+            Activate()
+            Focus()
+        Catch ex As Exception
         End Try
     End Sub
 
@@ -373,7 +368,7 @@ Partial Public Class MainWindow
                             strSendMsg += "De e-mail toch verzenden?"
                             ' Any answer other than Yes leaves the whole method, so no later
                             ' patient gets an e-mail and the status text is not reset.
-                            If MsgBox(strSendMsg, MsgBoxStyle.Question Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.MsgBoxSetForeground Or MsgBoxStyle.OkCancel Or MsgBoxStyle.DefaultButton2, "MeldaVik") <> MsgBoxResult.Yes Then
+                            If MsgBox(strSendMsg, MsgBoxStyle.Question Or MsgBoxStyle.YesNoCancel Or MsgBoxStyle.MsgBoxSetForeground Or MsgBoxStyle.DefaultButton2, "MeldaVik") <> MsgBoxResult.Yes Then
                                 Exit Sub
                             End If
                         End If
@@ -390,7 +385,7 @@ Partial Public Class MainWindow
                             End If
                             strSendMsg += DateAdd(DateInterval.WeekOfYear, DelayTimeInMonths_EMail, dLastSend) & "." & Environment.NewLine & Environment.NewLine
                             strSendMsg += "De e-mail toch verzenden?"
-                            If MsgBox(strSendMsg, MsgBoxStyle.Question Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.MsgBoxSetForeground Or MsgBoxStyle.OkCancel Or MsgBoxStyle.DefaultButton2, "MeldaVik") <> MsgBoxResult.Yes Then
+                            If MsgBox(strSendMsg, MsgBoxStyle.Question Or MsgBoxStyle.YesNoCancel Or MsgBoxStyle.MsgBoxSetForeground Or MsgBoxStyle.DefaultButton2, "MeldaVik") <> MsgBoxResult.Yes Then
                                 Exit Sub
                             End If
                         End If

@@ -259,8 +259,7 @@ Partial Public Class MainWindow
         ' SHA-256 gives 32 bytes, which Base64 turns into a 44-character string ending in "=". Any
         ' stored value compared with this must use the same UTF-8 input and Base64 form, not hex.
         ' A Nothing argument throws in GetBytes.
-        Dim hash As String = Convert.ToBase64String(SHA256.Create().ComputeHash(bytes), Base64FormattingOptions.None)
-        Return hash
+        Return Convert.ToBase64String(SHA256.Create().ComputeHash(bytes), Base64FormattingOptions.None)
     End Function
 
 

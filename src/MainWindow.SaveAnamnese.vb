@@ -48,7 +48,6 @@ Partial Public Class MainWindow
         Dim lAnamneseMeldaVik() As Integer
         Dim iIndexA As Integer
         Dim iIndexB As Integer
-        Dim lValue As Integer
         ' Matrix values to insert, indexed like the matrix arrays. 0 means no row for that slot.
         Dim lAnamnese(239) As Integer
         Dim lRecordA As Integer
@@ -64,7 +63,6 @@ Partial Public Class MainWindow
         Catch ex As Exception
             dateAnamnese = Now()
         End Try
-        cmd = New OleDbCommand
         sSQL = "SELECT "
         sSQL = sSQL & "Treatment.Treatment_ID, "
         sSQL = sSQL & "Treatment.TreatmentDate, "
@@ -200,7 +198,6 @@ Partial Public Class MainWindow
             ' patient row is found.
             Try
                 While dr.Read = True
-                    dr("DetailsAnamnesisSocial").ToString()
                     dateLastModified = dr("LastModified_AnamnesisMedical")
                 End While
             Catch ex As Exception

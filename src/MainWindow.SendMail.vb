@@ -48,7 +48,6 @@ Partial Public Class MainWindow
 			ConfigFields("http://schemas.microsoft.com/cdo/configuration/smtpconnectiontimeout").Value = 60
 			ConfigFields("http://schemas.microsoft.com/cdo/configuration/smtpaccountname").Value = ActivePatient.CurrentPractice_Name
 			Dim SendUserName As String = String.Empty
-			Dim BodyText As String
 			Dim Specialty As String
 			Dim AtPosition As Integer
 			' Case-insensitive substring match, so any server name containing zorgmail or lifeline
@@ -115,7 +114,6 @@ Partial Public Class MainWindow
 			ConfigFields.Update()
 			Mail.Configuration = Config
 
-			BodyText = String.Empty
 			' Templates spelled without the diaeresis take precedence. Only when no file matches
 			' "patient*" are the "patiënt" files used. A missing file throws and ends in the error
 			' dialog.
@@ -131,12 +129,10 @@ Partial Public Class MainWindow
 						Mail.Subject = ActivePatient.CurrentPractice_Name & ": verzoek invullen gezondheidsvragenlijst"
 					End If
 				ElseIf ActivePatient.ActivationUrl <> "" Then
-					BodyText = My.Computer.FileSystem.ReadAllText(RalveVioModule.GetCurrentPath_Templates & "RalveVio Email naar patiënt nieuw.txt", System.Text.Encoding.UTF8)
-					Mail.TextBody = BodyText
+					Mail.TextBody = My.Computer.FileSystem.ReadAllText(RalveVioModule.GetCurrentPath_Templates & "RalveVio Email naar patiënt nieuw.txt", System.Text.Encoding.UTF8)
 					Mail.Subject = ActivePatient.CurrentPractice_Name & ": verzoek MijnMedicijn account te activeren"
 				Else
-					BodyText = My.Computer.FileSystem.ReadAllText(RalveVioModule.GetCurrentPath_Templates & "RalveVio Email naar patiënt bestaand.txt", System.Text.Encoding.UTF8)
-					Mail.TextBody = BodyText
+					Mail.TextBody = My.Computer.FileSystem.ReadAllText(RalveVioModule.GetCurrentPath_Templates & "RalveVio Email naar patiënt bestaand.txt", System.Text.Encoding.UTF8)
 					Mail.Subject = ActivePatient.CurrentPractice_Name & ": verzoek invullen gezondheidsvragenlijst"
 				End If
 			ElseIf RalveVioModule.IsHTML Then
@@ -148,12 +144,10 @@ Partial Public Class MainWindow
 					Mail.Subject = ActivePatient.CurrentPractice_Name & ": verzoek invullen gezondheidsvragenlijst"
 				End If
 			ElseIf ActivePatient.ActivationUrl <> "" Then
-				BodyText = My.Computer.FileSystem.ReadAllText(RalveVioModule.GetCurrentPath_Templates & "RalveVio Email naar patient nieuw.txt", System.Text.Encoding.UTF8)
-				Mail.TextBody = BodyText
+				Mail.TextBody = My.Computer.FileSystem.ReadAllText(RalveVioModule.GetCurrentPath_Templates & "RalveVio Email naar patient nieuw.txt", System.Text.Encoding.UTF8)
 				Mail.Subject = ActivePatient.CurrentPractice_Name & ": verzoek MijnMedicijn account te activeren"
 			Else
-				BodyText = My.Computer.FileSystem.ReadAllText(RalveVioModule.GetCurrentPath_Templates & "RalveVio Email naar patient bestaand.txt", System.Text.Encoding.UTF8)
-				Mail.TextBody = BodyText
+				Mail.TextBody = My.Computer.FileSystem.ReadAllText(RalveVioModule.GetCurrentPath_Templates & "RalveVio Email naar patient bestaand.txt", System.Text.Encoding.UTF8)
 				Mail.Subject = ActivePatient.CurrentPractice_Name & ": verzoek invullen gezondheidsvragenlijst"
 			End If
 

@@ -39,8 +39,6 @@ Partial Public Class MainWindow
         End If
 
         Dim oleDbCmd As OleDb.OleDbCommand
-
-        oleDbCmd = New OleDb.OleDbCommand
         sql = ""
 
         sql = sql & "SELECT "

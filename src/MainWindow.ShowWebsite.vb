@@ -155,8 +155,7 @@ Partial Public Class MainWindow
                     bFailed = False
                     Try
 
-                        Dim directoryInfo As DirectoryInfo = Nothing
-                        directoryInfo = Directory.CreateDirectory(UserProfile_AppData_Directory_Temp)
+                        Dim directoryInfo As DirectoryInfo = Directory.CreateDirectory(UserProfile_AppData_Directory_Temp)
                         ' The first attempt keeps WebView2 user data in
                         ' UserProfile_AppData_Directory_Temp. The next block retries with a folder
                         ' under the roaming ApplicationData path, and "Browser Edge 2" in the
@@ -171,8 +170,7 @@ Partial Public Class MainWindow
                     If bFailed = True Then
                         bFailed = False
                         Try
-                            Dim directoryInfo As DirectoryInfo = Nothing
-                            directoryInfo = Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "MeldaVik\Database Test\Temp\"))
+                            Dim directoryInfo As DirectoryInfo = Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "MeldaVik\Database Test\Temp\"))
                             Dim webViewEnvironment = Await CoreWebView2Environment.CreateAsync(userDataFolder:=directoryInfo.FullName)
                             Await WebBrowserRalveVio.EnsureCoreWebView2Async(webViewEnvironment)
                             lblStatusBar_Browser.Content = "Browser Edge 2"

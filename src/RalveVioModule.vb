@@ -227,14 +227,14 @@ Module RalveVioModule
         ' The default key is under HKEY_CURRENT_USER\Software\VB and VBA Program Settings, where
         ' the VB SaveSetting and GetSetting functions keep their values.
         m_strRegistryPath = "Software\VB and VBA Program Settings\" & (CurrentSoftwareTitle() & "\")
-        If Trim(My.Application.MijnCommand.ToString()) <> "" Then
+        If Trim(My.Application.MijnCommand) <> "" Then
             ' The text from index 2 up to the first "]" overrides the software title in the
             ' registry path. Example: "/[Demo] x" has "]" at index 6, which gives Substring(2, 4)
             ' = "Demo". A "]" at index 0 or 1 gives a negative length and Substring throws, and
             ' this runs before the Try.
-            Dim iCurrentPosition As Integer = My.Application.MijnCommand.ToString().IndexOf("]")
+            Dim iCurrentPosition As Integer = My.Application.MijnCommand.IndexOf("]")
             If iCurrentPosition > -1 Then
-                Dim strCurrentSoftwareTitle As String = Trim(My.Application.MijnCommand.ToString().Substring(2, iCurrentPosition - 2))
+                Dim strCurrentSoftwareTitle As String = Trim(My.Application.MijnCommand.Substring(2, iCurrentPosition - 2))
                 If strCurrentSoftwareTitle <> "" Then
                     m_strRegistryPath = "Software\VB and VBA Program Settings\" & strCurrentSoftwareTitle & "\"
                 End If
@@ -289,7 +289,7 @@ Module RalveVioModule
             Else
                 ' With no database setting, the test database under the roaming application data
                 ' folder is used. Its path contains "Test", so test mode follows below.
-                strDatabaseNameAndDirectory = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString() & "\MeldaVik\Database Test\MeldaVik.mdb"
+                strDatabaseNameAndDirectory = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\MeldaVik\Database Test\MeldaVik.mdb"
                 m_strConnection = ("Provider=Microsoft.Jet.OLEDB.4.0;User Id=admin;Password=;Data Source=" & strDatabaseNameAndDirectory)
             End If
 
@@ -314,7 +314,7 @@ Module RalveVioModule
                 ElseIf InStr(strDatabaseNameAndDirectory, "MeldaVikSQL.mdf") <> 0 Then
                     strPath = Replace(strDatabaseNameAndDirectory, "\MeldaVikSQL.mdf", "\")
                 Else
-                    strPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal).ToString() & "\MeldaVik\Database Test\"
+                    strPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "\MeldaVik\Database Test\"
                 End If
             Else
 
@@ -329,7 +329,7 @@ Module RalveVioModule
                 Else
                     ' Production mode also falls back to the "Database Test" folder under
                     ' Documents when the file has another name.
-                    strPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal).ToString() & "\MeldaVik\Database Test\"
+                    strPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "\MeldaVik\Database Test\"
                 End If
             End If
         Catch ex As Exception
@@ -919,7 +919,7 @@ Module RalveVioModule
                         ' Val reads the leading number of the description: "1234 abc" gives 1234,
                         ' and text without a leading number gives 0. With several rows, the last
                         ' one wins.
-                        m_lCurrentVersionMeldaVik = CLng(Val(rsGetCurrentVersionMeldaVik(0).ToString).ToString)
+                        m_lCurrentVersionMeldaVik = CLng(Val(rsGetCurrentVersionMeldaVik(0).ToString))
                     Loop
                     rsGetCurrentVersionMeldaVik.Close()
                 End If
@@ -986,7 +986,7 @@ Module RalveVioModule
                         End If
 
                         If strResponseError = "" Then
-                            strResultRalveVio = (CType(JObject.Parse(strResponseRalveVio), JObject)).SelectToken("Result")
+                            strResultRalveVio = JObject.Parse(strResponseRalveVio).SelectToken("Result")
                             ' The practice counts as registered only when Result is exactly "OK".
                             ' In that case the user also gets a message box at once, besides the
                             ' returned text.

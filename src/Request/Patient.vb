@@ -81,7 +81,7 @@ Namespace Request
                 ' quietly and skips this block instead of throwing.
                 If DateTime.TryParse(AnamneseDatum, Anamnesedate) Then
                     If Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now) Then
-                        EMail2Send = If(Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now), False, True)
+                        EMail2Send = False
                     Else
                         EMail2Send = True
                     End If
@@ -93,7 +93,7 @@ Namespace Request
                 ' DelayTimeInMonths_EMail weeks. With 2, a mail sent 3 weeks ago is resent and one
                 ' sent 1 week ago is not.
                 If DateTime.TryParse(EMail_HasBeenSent, Anamnesedate) Then
-                    EMail2Send = If(Anamnesedate < DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now), True, False)
+                    EMail2Send = Anamnesedate < DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now)
                 Else
                     EMail2Send = True
                 End If
@@ -109,7 +109,7 @@ Namespace Request
                 Dim Anamnesedate As DateTime
                 If DateTime.TryParse(AnamneseDatum, Anamnesedate) Then
                     If Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now) Then
-                        EMailRecieved = If(Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now), True, False)
+                        EMailRecieved = True
                     Else
                         EMailRecieved = False
                     End If
@@ -119,7 +119,7 @@ Namespace Request
                 ' A received date within the last DelayTimeInMonths_EMail weeks counts as
                 ' received. DateInterval.WeekOfYear makes DateAdd step in whole weeks.
                 If DateTime.TryParse(EMail_HasBeenRecieved, Anamnesedate) Then
-                    EMailRecieved = If(Anamnesedate > DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now), True, False)
+                    EMailRecieved = Anamnesedate > DateAdd(DateInterval.WeekOfYear, -DelayTimeInMonths_EMail, Now)
                 Else
                     ' With no parseable received date, the result is still True.
                     EMailRecieved = True
@@ -139,8 +139,7 @@ Namespace Request
 
                 Dim Anamnesedate As DateTime
                 If DateTime.TryParse(AnamneseDatum, Anamnesedate) Then
-                    Dim Datechecked As Boolean
-                    Datechecked = If(Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now), True, False)
+                    Dim Datechecked As Boolean = Anamnesedate > DateAdd(DateInterval.Month, -DelayTimeInMonths, Now)
                     If Datechecked Then
                         EMailDescription = "Anamnese nog " & (DelayTimeInMonths + 1 - DateDiff(DateInterval.Month, Anamnesedate, Now)).ToString & " maanden geldig"
                     Else
@@ -166,8 +165,6 @@ Namespace Request
                 ElseIf EMail_HasBeenSent = "Patiënt geen e-mail" Then
                     Return "n.v.t."
                 ElseIf EMail_HasBeenSent = "Patiënt niet akkoord" Then
-                    Return "n.v.t."
-                ElseIf EMail_HasBeenSent = "Praktijk niet toegevoegd" Then
                     Return "n.v.t."
                 ElseIf EMail_HasBeenSent = "Praktijk niet toegevoegd" Then
                     Return "n.v.t."

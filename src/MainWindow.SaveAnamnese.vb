@@ -35,11 +35,6 @@ Partial Public Class MainWindow
         ' One slot per PostIt Element 34..39. While reading, "***" marks a slot with no row yet.
         ' Afterwards it marks a note that needs no new row.
         Dim sItems(5) As String
-        Dim sItemValue As String = String.Empty
-        Dim dateOld As Date = "1/1/1900"
-        Dim dateTreatment As Date = "1/1/1900"
-        Dim dateOldA As Date = "1/1/1900"
-        Dim dateTreatmentA As Date = "1/1/1900"
         ' Base of the ASA item tariff: the class is added to it, so class 3 gives 5803.
         Dim lAnamneseValue As Integer = 5800
         Dim dateLastModified As Date

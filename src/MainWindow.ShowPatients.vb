@@ -59,10 +59,6 @@ Partial Public Class MainWindow
         comboBoxMessages.Visibility = Visibility.Hidden
 
         Dim iPatient_ID As Integer = 0
-        Dim strPatientADDR_NamePrefix As String = String.Empty
-        Dim strPatientADDR_HouseNumber As String = String.Empty
-        Dim strPatientADDR_AddressNumber As String = String.Empty
-        Dim strPatientADDR_AddressNumberAddition As String = String.Empty
         Dim strPatientADDR_BirthDate As String = String.Empty
         Dim strPatientADDR_Gender As String = String.Empty
         Dim strPatientADDR_GenderLetter As String = String.Empty
@@ -71,39 +67,34 @@ Partial Public Class MainWindow
         Dim strPatientADDR_VNummer As String = String.Empty
         Dim strPatientADDR_NameSur As String = String.Empty
         Dim strPatientADDR_Country As String = String.Empty
-        Dim strPatientADDR_URL As String = String.Empty
+        Dim strPatientADDR_EMail As String = String.Empty
         Dim strPatientADDR_PhoneNumber As String = String.Empty
         Dim strPatientADDR_GSM As String = String.Empty
         Dim strPatientADDR_Card_Number As String = String.Empty
         Dim strPatientADDR_AMP_Number As String = String.Empty
-        Dim strPatientADDR_Comment As String = String.Empty
         Dim strASA_ID_DB As String = String.Empty
         Dim strPatientADDR_LastName As String = String.Empty
         Dim strMedicalInfo As String = String.Empty
-        Dim strDetailsPhysicalExamination As String = String.Empty
-        Dim strDetailsPhysicalExamination_Md As String = String.Empty
+        Dim strDetailsAnamnesisMedical As String = String.Empty
+        Dim strDetailsAnamnesisSocial As String = String.Empty
         Dim strPatientADDR_NameInitials As String = String.Empty
         Dim strPatientADDR_NameFirst As String = String.Empty
         Dim strPatientADDR_Particle As String = String.Empty
         Dim strPatientADDR_PartnerName As String = String.Empty
         Dim strPatientADDR_PartnerParticle As String = String.Empty
-        Dim strPatientADDR_NameMiddle As String = String.Empty
+        Dim strPatientADDR_LastNameOrder As String = String.Empty
         Dim strPatientADDR_Street As String = String.Empty
         Dim strPatientADDR_PostalCode As String = String.Empty
         Dim strPatientADDR_Place As String = String.Empty
         Dim mActivationUrl As String = String.Empty
         Dim mReminderUrl As String = String.Empty
         Dim strLastModified_AnamnesisMedical_db As String = String.Empty
-        Dim strToken As String = String.Empty
-        Dim strGuid As String = String.Empty
         Dim blnPatient_HasBSN As Boolean = True
         Dim strBSN_db As String = String.Empty
         Dim strBSN_URLEncoded As String = String.Empty
-        Dim strPatientBsnEncoded As String = String.Empty
         Dim blnNoDatabase As Boolean = False
         Dim blnGotNoConnectyData As Boolean = False
         Dim dtStartDirect As DateTime = DateTime.Now
-        Dim dtFrom As DateTime = DateTime.Now
         Dim strSql As String = String.Empty
         Dim iTelPatients As Integer = 0
         LastAnswer_Agb_NotAvailable = MsgBoxResult.Cancel
@@ -657,11 +648,11 @@ retry:
 
                         strPatientADDR_NameFirst = reader("FirstName").ToString.Trim
 
-                        Dim iHelper As Int64
-                        iHelper = CLng(Val(reader("LastName_Order_ID").ToString))
-                        If iHelper < 0 Or iHelper > 5 Then iHelper = 0
+                        Dim iLastNameOrder As Int64
+                        iLastNameOrder = CLng(Val(reader("LastName_Order_ID").ToString))
+                        If iLastNameOrder < 0 Or iLastNameOrder > 5 Then iLastNameOrder = 0
 
-                        strPatientADDR_NameMiddle = iHelper.ToString
+                        strPatientADDR_LastNameOrder = iLastNameOrder.ToString
 
                         ' adresgegevens
                         strPatientADDR_Street = reader("Address").ToString.Trim
@@ -706,7 +697,7 @@ retry:
                                 strPatientADDR_Country = "Nederland"
                         End Select
 
-                        strPatientADDR_URL = reader("E_Mail").ToString.Trim
+                        strPatientADDR_EMail = reader("E_Mail").ToString.Trim
 
                         strPatientADDR_PhoneNumber = reader("Telephone_Private").ToString.Trim
                         If strPatientADDR_PhoneNumber <> "" Then
@@ -815,8 +806,8 @@ retry:
                         strCurrentText = strCurrentText & Environment.NewLine
 
                         strMedicalInfo = reader("MedicalInfo").ToString
-                        strDetailsPhysicalExamination = reader("DetailsAnamnesisMedical").ToString
-                        strDetailsPhysicalExamination_Md = reader("DetailsAnamnesisSocial").ToString
+                        strDetailsAnamnesisMedical = reader("DetailsAnamnesisMedical").ToString
+                        strDetailsAnamnesisSocial = reader("DetailsAnamnesisSocial").ToString
 
 
                         CurrentPatient = New Patient With {
@@ -826,7 +817,7 @@ retry:
                             .LastName = strPatientADDR_NameSur,
                             .Particle = strPatientADDR_Particle,
                             .PartnerName = strPatientADDR_PartnerParticle & strPatientADDR_PartnerName,
-                            .VekisCode = strPatientADDR_NameMiddle,
+                            .VekisCode = strPatientADDR_LastNameOrder,
                             .Aanschrijfnaam = strPatientADDR_LastName,
                             .Address = strPatientADDR_Street,
                             .City = strPatientADDR_Place,
@@ -841,7 +832,7 @@ retry:
                             .BsnHashedURL = strBSN_URLEncoded,
                             .Gender = strPatientADDR_Gender,
                             .Geslacht = strPatientADDR_GenderLetter,
-                            .EMail = strPatientADDR_URL,
+                            .EMail = strPatientADDR_EMail,
                             .EMail_Verzonden = "Nee",
                             .Height = strPatientADDR_Length,
                             .Weight = strPatientADDR_Weight,
@@ -849,8 +840,8 @@ retry:
                             .Patient_ID = iPatient_ID,
                             .MeldaVikNr = strPatientADDR_AMP_Number,
                             .MedicalInfo = strMedicalInfo,
-                            .DetailsAnamnesisMedical = strDetailsPhysicalExamination,
-                            .DetailsAnamnesisSocial = strDetailsPhysicalExamination_Md,
+                            .DetailsAnamnesisMedical = strDetailsAnamnesisMedical,
+                            .DetailsAnamnesisSocial = strDetailsAnamnesisSocial,
                             .MTI = ""
                         }
 

@@ -634,19 +634,19 @@ Partial Public Class MainWindow
                             ' Only a first line of exactly "TRUE", with the five lines read
                             ' below present, makes this field supply the mail settings, and
                             ' that choice also turns SSL on.
-                            If UBound(s) >= 8 AndAlso s(0).ToString = "TRUE" Then
+                            If UBound(s) >= 8 AndAlso s(0) = "TRUE" Then
                                 bExtraDataUsed = True
-                                Practice_E_Mail_SMTPServer = s(2).ToString
-                                Practice_E_Mail_SMTPServerPort = s(4).ToString()
-                                Practice_E_Mail_SendUserName = s(6).ToString
-                                Practice_E_Mail_SendPassword = s(8).ToString
+                                Practice_E_Mail_SMTPServer = s(2)
+                                Practice_E_Mail_SMTPServerPort = s(4)
+                                Practice_E_Mail_SendUserName = s(6)
+                                Practice_E_Mail_SendPassword = s(8)
                                 Practice_UseSSL = True
                             End If
                             ' The eighth line, when present, can turn SSL on independently of
                             ' the first line.
                             ' Nothing here turns it off, so when neither flag is "TRUE" the
                             ' value taken from UseSSL stays.
-                            If UBound(s) >= 14 AndAlso s(14).ToString = "TRUE" Then Practice_UseSSL = True
+                            If UBound(s) >= 14 AndAlso s(14) = "TRUE" Then Practice_UseSSL = True
                         End If
                     End If
                     ' Without usable settings in PracticeSpecific_4, the practice's own mail

@@ -84,7 +84,6 @@ Module RalveVioModule
             ' CreateSubKey makes the key when it is missing, so the settings below are read from
             ' an existing, possibly empty key. The message only shows when it returns Nothing.
             If My.Computer.Registry.CurrentUser.CreateSubKey(RegistryPath & "RalveVio") IsNot Nothing Then
-                My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "RalveVio")
 
                 ' These fields are cleared directly because the URL setters cannot take an empty
                 ' string. Clearing them makes a repeated call fall back to the defaults instead of
@@ -258,17 +257,13 @@ Module RalveVioModule
                     Dim strDatabaseSQLServer_Password As String = String.Empty
                     If strDatabaseSQLServer_UserId = "" Then
                         strDatabaseSQLServer_Password = ""
-                    ElseIf strDatabaseSQLServer_UserId = "" Then
-                        strDatabaseSQLServer_Password = ""
                     Else
                         strDatabaseSQLServer_Password = ""
                         If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "StartUp").GetValue("SQLServer_Password") IsNot Nothing Then
                             strDatabaseSQLServer_Password = My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup").GetValue("SQLServer_Password").ToString()
                         End If
                         If strDatabaseSQLServer_Password = "" Then
-                            If strDatabaseSQLServer_Password = "" Then
-                                strDatabaseSQLServer_Password = "YOUR_SQLSERVER_PASSWORD"
-                            End If
+                            strDatabaseSQLServer_Password = "YOUR_SQLSERVER_PASSWORD"
                         End If
                     End If
                     ' An empty user id selects Windows authentication, and the password is not

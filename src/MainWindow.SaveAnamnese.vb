@@ -284,10 +284,10 @@ Partial Public Class MainWindow
                 drMatrix = dr
                 Dim lAnamneseMatrix_DateRecord(239) As Integer
                 Dim Anamnese As Integer
-                Dim IsIndexA As Integer = 0
-                Dim IsIndexB As Integer = 0
-                Dim iIsGroup As Integer = 0
-                Dim iIsType As Integer = 0
+                Dim iMatrixA As Integer = 0
+                Dim iMatrixB As Integer = 0
+                Dim iMatrixGroup As Integer = 0
+                Dim iSlot As Integer = 0
                 Dim iCurrentIndex As Integer
                 ' Matrix holds group*10000 + B*100 + A, so 10305 gives group 1, B 3 and A 5. Rows
                 ' arrive newest first. The strict "<" date checks below therefore let the newest
@@ -297,27 +297,27 @@ Partial Public Class MainWindow
                     TreatmentDate = dr("TreatmentDate")
                     lRecordA = dr("AnamnesisMedical_ID")
                     Anamnese = dr("Matrix")
-                    IsIndexB = (Anamnese Mod 10000) \ 100
-                    IsIndexA = Anamnese Mod 10000 Mod 100
-                    iIsGroup = Anamnese \ 10000
-                    iIsType = 0
+                    iMatrixB = (Anamnese Mod 10000) \ 100
+                    iMatrixA = Anamnese Mod 10000 Mod 100
+                    iMatrixGroup = Anamnese \ 10000
+                    iSlot = 0
                     ' Rows outside group 0..2, A 0..40 or B 0..78 are skipped. These are the same
                     ' bounds as dateAnamneseMeldaVik.
-                    If iIsGroup > 2 Or iIsGroup < 0 Then
+                    If iMatrixGroup > 2 Or iMatrixGroup < 0 Then
                         ' do nothing
-                    ElseIf IsIndexA > 40 Or IsIndexA < 0 Then
+                    ElseIf iMatrixA > 40 Or iMatrixA < 0 Then
                         ' do nothing
-                    ElseIf IsIndexB > 78 Or IsIndexB < 0 Then
+                    ElseIf iMatrixB > 78 Or iMatrixB < 0 Then
                         ' do nothing
-                    ElseIf IsIndexB = 2 Then
+                    ElseIf iMatrixB = 2 Then
                         ' ASA rows have group 1, B 2 and A 0..4, and they hold class 5 - A, so
                         ' 10203 is class 2. When the ASA label differs, slot 235 + class gets the
                         ' label's class in the same encoding. For example, label 3 fills slot 238
                         ' with 10202 and makes the ASA item 5803. The label is expected to hold
                         ' 1..4 so that the slot stays within 236..239.
-                        If iIsGroup = 1 And IsIndexA < 5 Then
-                            iIsType = 235
-                            If m_dateAnamnesisMatrix(iIsType) < TreatmentDate Then
+                        If iMatrixGroup = 1 And iMatrixA < 5 Then
+                            iSlot = 235
+                            If m_dateAnamnesisMatrix(iSlot) < TreatmentDate Then
                                 Dim iAnamnese As Integer = 1
                                 Try
                                     ' A label that is not a number counts as class 1.
@@ -325,13 +325,13 @@ Partial Public Class MainWindow
                                 Catch ex As Exception
                                     iAnamnese = 1
                                 End Try
-                                m_dateAnamnesisMatrix(iIsType) = TreatmentDate
-                                lAnamneseMatrix_DateRecord(iIsType) = lRecordA
-                                If (5 - IsIndexA <> iAnamnese) Then
-                                    iIsType = iIsType + iAnamnese
-                                    m_lAnamnesisMatrix_MeldaVik(iIsType) = iIsGroup * 10000 + IsIndexB * 100 + (5 - iAnamnese)
-                                    m_dateAnamnesisMatrix(iIsType) = TreatmentDate
-                                    lAnamneseMatrix_DateRecord(iIsType) = lRecordA
+                                m_dateAnamnesisMatrix(iSlot) = TreatmentDate
+                                lAnamneseMatrix_DateRecord(iSlot) = lRecordA
+                                If (5 - iMatrixA <> iAnamnese) Then
+                                    iSlot = iSlot + iAnamnese
+                                    m_lAnamnesisMatrix_MeldaVik(iSlot) = iMatrixGroup * 10000 + iMatrixB * 100 + (5 - iAnamnese)
+                                    m_dateAnamnesisMatrix(iSlot) = TreatmentDate
+                                    lAnamneseMatrix_DateRecord(iSlot) = lRecordA
                                     bIsItems(8) = True
                                     ' This runs at most once per read. Slot 235's date has just
                                     ' been raised to this row's date, and every later row is the
@@ -344,50 +344,49 @@ Partial Public Class MainWindow
                         ' When A is above 37 and B is above 52, the row goes to fixed slot 2 for
                         ' group 2 and to slot 122 otherwise. The value is group*10000 + 5600 + A,
                         ' or 0 when B Mod 26 = 4; in the range 53..78 that only holds for B = 56.
-                        If IsIndexA > 37 And IsIndexB > 52 Then
-                            If iIsGroup = 2 Then
-                                iIsType = 2
-                                If m_lAnamnesisMatrix_MeldaVik(iIsType) >= 0 Then
-                                    If m_dateAnamnesisMatrix(iIsType) < TreatmentDate Then
-                                        If IsIndexB Mod 26 <> 4 Then
-                                            m_lAnamnesisMatrix_MeldaVik(iIsType) = iIsGroup * 10000 + 5600 + IsIndexA
+                        If iMatrixA > 37 And iMatrixB > 52 Then
+                            If iMatrixGroup = 2 Then
+                                iSlot = 2
+                                If m_lAnamnesisMatrix_MeldaVik(iSlot) >= 0 Then
+                                    If m_dateAnamnesisMatrix(iSlot) < TreatmentDate Then
+                                        If iMatrixB Mod 26 <> 4 Then
+                                            m_lAnamnesisMatrix_MeldaVik(iSlot) = iMatrixGroup * 10000 + 5600 + iMatrixA
                                         Else
-                                            m_lAnamnesisMatrix_MeldaVik(iIsType) = 0
+                                            m_lAnamnesisMatrix_MeldaVik(iSlot) = 0
                                         End If
                                     End If
                                 End If
                             Else
-                                iIsType = 122
-                                If m_lAnamnesisMatrix_MeldaVik(iIsType) >= 0 Then
-                                    If m_dateAnamnesisMatrix(iIsType) < TreatmentDate Then
-                                        If IsIndexB Mod 26 <> 4 Then
-                                            m_lAnamnesisMatrix_MeldaVik(iIsType) = iIsGroup * 10000 + 5600 + IsIndexA
+                                iSlot = 122
+                                If m_lAnamnesisMatrix_MeldaVik(iSlot) >= 0 Then
+                                    If m_dateAnamnesisMatrix(iSlot) < TreatmentDate Then
+                                        If iMatrixB Mod 26 <> 4 Then
+                                            m_lAnamnesisMatrix_MeldaVik(iSlot) = iMatrixGroup * 10000 + 5600 + iMatrixA
                                         Else
-                                            m_lAnamnesisMatrix_MeldaVik(iIsType) = 0
+                                            m_lAnamnesisMatrix_MeldaVik(iSlot) = 0
                                         End If
                                     End If
                                 End If
                             End If
-                            lAnamneseMatrix_DateRecord(iIsType) = lRecordA
-                            m_dateAnamnesisMatrix(iIsType) = TreatmentDate
+                            lAnamneseMatrix_DateRecord(iSlot) = lRecordA
+                            m_dateAnamnesisMatrix(iSlot) = TreatmentDate
                         Else
                             ' Every other row is keyed by group, A and the first B of its 26-wide
                             ' block (4, 30 or 56). Example: group 1, A 7, B 31 gives (30 \ 26)*26
                             ' + 4 = 30, so the key is 1000730. The result of
                             ' GetOrdinalNumberMeldaVik is used as the slot index.
-                            iCurrentIndex = iIsGroup * 1000000 + IsIndexA * 100 + (((IsIndexB - 1) \ 26) * 26 + 4)
-                            iIsType = GetOrdinalNumberMeldaVik(iCurrentIndex)
-                            If m_dateAnamnesisMatrix(iIsType) < TreatmentDate Then
-                                m_lAnamnesisMatrix_MeldaVik(iIsType) = Anamnese
-                                lAnamneseMatrix_DateRecord(iIsType) = lRecordA
-                                m_dateAnamnesisMatrix(iIsType) = TreatmentDate
+                            iCurrentIndex = iMatrixGroup * 1000000 + iMatrixA * 100 + (((iMatrixB - 1) \ 26) * 26 + 4)
+                            iSlot = GetOrdinalNumberMeldaVik(iCurrentIndex)
+                            If m_dateAnamnesisMatrix(iSlot) < TreatmentDate Then
+                                m_lAnamnesisMatrix_MeldaVik(iSlot) = Anamnese
+                                lAnamneseMatrix_DateRecord(iSlot) = lRecordA
+                                m_dateAnamnesisMatrix(iSlot) = TreatmentDate
                             End If
                         End If
                     End If
                 End While
                 dr.Close()
-                Dim lGrootKleinGebit As Integer = 0
-                IsIndexB = 0
+                iMatrixB = 0
                 iIndexA = LBound(m_lAnamnesisMatrix_Drasatra)
                 iIndexB = UBound(m_lAnamnesisMatrix_Drasatra)
                 ' This walks every slot once, compares the incoming matrix with the stored one and
@@ -400,12 +399,11 @@ Partial Public Class MainWindow
                         ' Subcondities
                         If (m_iAnamnesisMatrix(iIndexA) Mod 100000) \ 10000 > 0 Then
                             ' The group head is compared even when the incoming value is 0. Such a
-                            ' 0 still sets flag 7 and the counter, but it adds no row, because
+                            ' 0 still sets flag 7, but it adds no row, because
                             ' only positive values are inserted.
                             If m_lAnamnesisMatrix_Drasatra(iIndexA) <> m_lAnamnesisMatrix_MeldaVik(iIndexA) Then
                                 lAnamnese(iIndexA) = m_lAnamnesisMatrix_Drasatra(iIndexA)
                                 bIsItems(7) = True
-                                lGrootKleinGebit = lGrootKleinGebit + 1
                             End If
                             iIndexA = iIndexA + 1
                             ' This continues through the group until the next slot with a main
@@ -416,7 +414,6 @@ Partial Public Class MainWindow
                                         If m_lAnamnesisMatrix_Drasatra(iIndexA) <> m_lAnamnesisMatrix_MeldaVik(iIndexA) Then
                                             lAnamnese(iIndexA) = m_lAnamnesisMatrix_Drasatra(iIndexA)
                                             bIsItems(7) = True
-                                            lGrootKleinGebit = lGrootKleinGebit + 1
                                         End If
                                     Else
                                         If m_lAnamnesisMatrix_MeldaVik(iIndexA) > 0 Then
@@ -425,13 +422,12 @@ Partial Public Class MainWindow
                                             ' value is written back with B - 3. Example: stored
                                             ' 10407 gives group 1, B 4 and A 7, which is written
                                             ' as 10107.
-                                            IsIndexB = (m_lAnamnesisMatrix_MeldaVik(iIndexA) Mod 100000 Mod 10000) \ 100
-                                            If IsIndexB Mod 26 = 4 Then
-                                                IsIndexA = m_lAnamnesisMatrix_MeldaVik(iIndexA) Mod 100000 Mod 10000 Mod 100
-                                                iIsGroup = (m_lAnamnesisMatrix_MeldaVik(iIndexA) Mod 100000) \ 10000
-                                                lAnamnese(iIndexA) = iIsGroup * 10000 + (IsIndexB - 3) * 100 + IsIndexA
+                                            iMatrixB = (m_lAnamnesisMatrix_MeldaVik(iIndexA) Mod 100000 Mod 10000) \ 100
+                                            If iMatrixB Mod 26 = 4 Then
+                                                iMatrixA = m_lAnamnesisMatrix_MeldaVik(iIndexA) Mod 100000 Mod 10000 Mod 100
+                                                iMatrixGroup = (m_lAnamnesisMatrix_MeldaVik(iIndexA) Mod 100000) \ 10000
+                                                lAnamnese(iIndexA) = iMatrixGroup * 10000 + (iMatrixB - 3) * 100 + iMatrixA
                                                 bIsItems(7) = True
-                                                lGrootKleinGebit = lGrootKleinGebit + 1
                                             End If
                                         End If
                                     End If
@@ -445,7 +441,6 @@ Partial Public Class MainWindow
                                         ' as 10904.
                                         lAnamnese(iIndexA) = m_lAnamnesisMatrix_MeldaVik(iIndexA) Mod 100000
                                         bIsItems(7) = True
-                                        lGrootKleinGebit = lGrootKleinGebit + 1
                                         iIndexA = iIndexB + 1
                                         Exit Do
                                     End If
@@ -463,13 +458,11 @@ Partial Public Class MainWindow
                                 If m_lAnamnesisMatrix_Drasatra(iIndexA) <> m_lAnamnesisMatrix_MeldaVik(iIndexA) Then
                                     lAnamnese(iIndexA) = m_lAnamnesisMatrix_Drasatra(iIndexA)
                                     bIsItems(7) = True
-                                    lGrootKleinGebit = lGrootKleinGebit + 1
                                 End If
                             Else
                                 If m_lAnamnesisMatrix_MeldaVik(iIndexA) > 0 Then
                                     lAnamnese(iIndexA) = m_lAnamnesisMatrix_MeldaVik(iIndexA) Mod 100000
                                     bIsItems(7) = True
-                                    lGrootKleinGebit = lGrootKleinGebit + 1
                                 End If
                             End If
                             iIndexA = iIndexA + 1
@@ -479,13 +472,11 @@ Partial Public Class MainWindow
                             If m_lAnamnesisMatrix_Drasatra(iIndexA) <> m_lAnamnesisMatrix_MeldaVik(iIndexA) Then
                                 lAnamnese(iIndexA) = m_lAnamnesisMatrix_Drasatra(iIndexA)
                                 bIsItems(7) = True
-                                lGrootKleinGebit = lGrootKleinGebit + 1
                             End If
                         Else
                             If m_lAnamnesisMatrix_MeldaVik(iIndexA) > 0 Then
                                 lAnamnese(iIndexA) = m_lAnamnesisMatrix_MeldaVik(iIndexA) Mod 100000
                                 bIsItems(7) = True
-                                lGrootKleinGebit = lGrootKleinGebit + 1
                             End If
                         End If
                         iIndexA = iIndexA + 1

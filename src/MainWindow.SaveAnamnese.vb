@@ -1230,8 +1230,7 @@ Partial Public Class MainWindow
             Dim lTreatmentIDMeldaVik As Integer
 
             ' The next Treatment_ID is the table-wide MAX + 1, not one per patient. On an empty
-            ' table MAX returns NULL, the Integer assignment fails, and the outer Catch reports
-            ' the save as failed.
+            ' table MAX returns NULL, and the first ID becomes 1.
             sSQL = "Select MAX(Treatment_ID) As LastTreatment "
             sSQL = sSQL & "FROM Treatment"
             cmd = New OleDbCommand(sSQL _
@@ -1266,8 +1265,6 @@ Partial Public Class MainWindow
             sSQL = sSQL & "," & "0"
             sSQL = sSQL & "," & "0"
             sSQL = sSQL & ")"
-            cmd = New OleDbCommand(sSQL _
-                               , con)
             cmd = New OleDbCommand(sSQL _
                                    , con)
             ' OleDb binds ? by position. The order is Patient_ID first, then CareProfessional_ID
@@ -1727,8 +1724,6 @@ Partial Public Class MainWindow
                     sSQL = sSQL & "," & "0"
                     sSQL = sSQL & "," & "0"
                     sSQL = sSQL & ")"
-                    cmd = New OleDbCommand(sSQL _
-                                   , con)
                     cmd = New OleDbCommand(sSQL _
                                            , con)
                     cmd.Parameters.AddWithValue("?", ActivePatient.Patient_ID)

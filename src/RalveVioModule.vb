@@ -622,14 +622,12 @@ Module RalveVioModule
             _CurrentCovidResult = Value
         End Set
     End Property
-#Disable Warning BC42301 ' XML-opmerking moet ongeldig zijn omdat deze geen XML-bevat. Hiermee voorkomt u typefouten en problemen bij het compileren.
     ''' <summary>
     ''' Function to GetParticle from string 'strToDo'
     ''' this Function get te best from string strToDo
     ''' </summary>
     ''' <returns>a string: Last Name</returns>
     Friend Function GetParticle(ByVal strToDo As String) As String
-#Enable Warning BC42301 ' XML-opmerking moet ongeldig zijn omdat deze geen XML-bevat. Hiermee voorkomt u typefouten en problemen bij het compileren.
         ' Returns the text after the first comma in the part before the first hyphen,
         ' left-trimmed. Example: "Berg, van den-Jansen, de" gives "van den". "Berg" gives "", and
         ' "Smit-Berg, van" gives "" because its comma comes after the hyphen. Blank input and
@@ -658,14 +656,12 @@ Module RalveVioModule
         End Try
     End Function
 
-#Disable Warning BC42301 ' XML-opmerking moet ongeldig zijn omdat deze geen XML-bevat. Hiermee voorkomt u typefouten en problemen bij het compileren.
     ''' <summary>
     ''' Function to PlacePreFixInFront from string 'strToDo'
     ''' this Function Place PreFix In Front from string strToDo
     ''' </summary>
     ''' <returns>a string: Last Name</returns>
     Friend Function PlacePreFixInFront(ByVal strToDo As String) As String
-#Enable Warning BC42301 ' XML-opmerking moet ongeldig zijn omdat deze geen XML-bevat. Hiermee voorkomt u typefouten en problemen bij het compileren.
         ' Moves the part after a comma in front of the part before it, for each side of the first
         ' hyphen, and joins the two sides with "-". Example: "Berg, van den-Jansen, de" gives "van
         ' den Berg-de Jansen" and "Berg, van" gives "van Berg". Text without a comma or hyphen
@@ -704,13 +700,11 @@ Module RalveVioModule
         End Try
     End Function
 
-#Disable Warning BC42301 ' XML-opmerking moet ongeldig zijn omdat deze geen XML-bevat. Hiermee voorkomt u typefouten en problemen bij het compileren.
     ''' <summary>
     ''' Function to Convert the Tariff code
     ''' </summary>
     ''' <returns>a string: Tariff code</returns>
     Friend Function TariffCode2TrimmedExtendedCode(ByVal sCode As String) As String
-#Enable Warning BC42301 ' XML-opmerking moet ongeldig zijn omdat deze geen XML-bevat. Hiermee voorkomt u typefouten en problemen bij het compileren.
 
         ' Uppercases and trims the code, then pads it with seven spaces so the Substring calls
         ' below stay in range for any length, even an empty code. A Nothing code throws
@@ -736,13 +730,11 @@ Module RalveVioModule
         TariffCode2TrimmedExtendedCode = TariffCode2TrimmedExtendedCode.Trim()
     End Function
 
-#Disable Warning BC42301 ' XML-opmerking moet ongeldig zijn omdat deze geen XML-bevat. Hiermee voorkomt u typefouten en problemen bij het compileren.
     ''' <summary>
     ''' Function to Convert the lCountSurfaces to a code
     ''' </summary>
     ''' <returns>a string: Surfaces code</returns>
     Friend Function UPT2Code(ByVal lCountSurfaces As Int64) As String
-#Enable Warning BC42301 ' XML-opmerking moet ongeldig zijn omdat deze geen XML-bevat. Hiermee voorkomt u typefouten en problemen bij het compileren.
         ' Below 100 the value is written with two digits; otherwise its last three digits are
         ' used. The ten-thousands and thousands digits then add letters and a trailing digit.
         ' Examples: 45 gives "45", 80012 gives "012CU", 12345 gives "345I1" and 20123 gives
@@ -1019,12 +1011,10 @@ Module RalveVioModule
         End Try
     End Function
 
-#Disable Warning BC42301 ' XML-opmerking moet ongeldig zijn omdat deze geen XML-bevat. Hiermee voorkomt u typefouten en problemen bij het compileren.
     ''' <summary>
     ''' Function to test for valid Url
     ''' </summary>
     Private Function IsValidUrl(url As String) As String
-#Enable Warning BC42301 ' XML-opmerking moet ongeldig zijn omdat deze geen XML-bevat. Hiermee voorkomt u typefouten en problemen bij het compileren.
         ' Returns an empty string when the address answers 200 OK. Otherwise it returns the status
         ' text, or an error message that names the login address.
         Dim strResponseError As String = String.Empty
